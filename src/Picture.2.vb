@@ -624,12 +624,7 @@ Partial Public Class Picture
     Private Sub miPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miPrint.Click
         Try
             If Me.ImageArray.GetUpperBound(1) < 100 Then Exit Sub
-            bln = True
-            pd = New System.Drawing.Printing.PrintDocument()
-            AddHandler pd.PrintPage, AddressOf pb_Print
-            ' Margins are in hundredths of an inch, so 50 gives half an inch on every side.
-            psObj.Margins = New System.Drawing.Printing.Margins(50, 50, 50, 50)
-            pd.DefaultPageSettings = psObj
+            New_Document()
             Me.PrintDialog.Document = pd
             If Me.PrintDialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 pd.Print()
@@ -646,5 +641,213 @@ Partial Public Class Picture
         End Try
     End Sub
 
+
+    ''' <summary>
+    ''' Makes the document that print and print preview render with pb_Print.
+    ''' </summary>
+    Private Sub New_Document()
+        bln = True
+        pd = New System.Drawing.Printing.PrintDocument()
+        AddHandler pd.PrintPage, AddressOf pb_Print
+        ' Margins are in hundredths of an inch, so 50 gives half an inch on every side.
+        psObj.Margins = New System.Drawing.Printing.Margins(50, 50, 50, 50)
+        pd.DefaultPageSettings = psObj
+    End Sub
+    Private Sub miPrintP_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miPrintP.Click
+        Try
+            If Me.ImageArray.GetUpperBound(1) < 100 Then Exit Sub
+            New_Document()
+            Preview.Document = pd
+            Preview.ShowDialog()
+        Catch ex As System.Exception
+        Finally
+            intStartp = 0 : intEndp = 0 : intScansPerPanelp = 0 : intPanelsPerPagep = 0 : sp = 0 : bpg = 0 : bln = False : intPage = 0
+        End Try
+    End Sub
+    Private Sub Page_Orientation(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miLandscape.Click, miPortrait.Click
+        Dim m As MenuItem = CType(sender, MenuItem)
+        Dim mm As MenuItem
+        For Each mm In m.Parent.MenuItems
+            mm.Checked = False
+        Next
+        m.Checked = True
+        psObj.Landscape = miLandscape.Checked
+    End Sub
+    Private Sub Picture_Resize(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Resize
+        ' The panels are laid out again once the size has stopped changing for tResize's interval.
+        tResize.Stop()
+        tResize.Start()
+    End Sub
+    Private Sub tResize_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tResize.Tick
+        tResize.Stop()
+        If Me.Size = fSize Then Exit Sub
+        fSize = Me.Size
+        Layout_Panels()
+        If Me.ImageArray.GetUpperBound(1) < 100 Then Exit Sub
+        DrawPlot(-1, -1)
+    End Sub
+    Private Sub miStats_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miStats.Click
+        If Me.ImageArray.GetUpperBound(1) < 100 Then Exit Sub
+        MsgBox("Base" & vbTab & "Peaks" & vbTab & "Average" & vbTab & "Spread" & vbTab & "Limit" & vbCrLf & _
+               "A" & vbTab & iCountA & vbTab & lngAveA & vbTab & Format(sA, "0.0") & vbTab & lA & vbCrLf & _
+               "C" & vbTab & iCountC & vbTab & lngAveC & vbTab & Format(sC, "0.0") & vbTab & lC & vbCrLf & _
+               "G" & vbTab & iCountG & vbTab & lngAveG & vbTab & Format(sG, "0.0") & vbTab & lG & vbCrLf & _
+               "T" & vbTab & iCountT & vbTab & lngAveT & vbTab & Format(sT, "0.0") & vbTab & lT, MsgBoxStyle.Information, "Peak heights")
+    End Sub
+    Private Sub miVisualStats_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miVisualStats.Click
+        miVisualStats.Checked = Not miVisualStats.Checked
+        bDraw_Average = miVisualStats.Checked
+        If Me.ImageArray.GetUpperBound(1) < 100 Then Exit Sub
+        DrawPlot(-1, -1)
+    End Sub
+    Private Sub miBaseCalling_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miBaseCalling.Click
+        If Me.ImageArray.GetUpperBound(1) < 100 Then Exit Sub
+        Dim str As String = InputBox("Height a sample must pass to be called as a base.", "Base calling cut off", Y.ToString)
+        If Not IsNumeric(str) Then Exit Sub
+        Y = CInt(str)
+        Read_data(ImageArray, False)
+    End Sub
+    Private Sub miSelectV_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miSelectV.Click
+        miSelectV.Checked = Not miSelectV.Checked
+        bVariant = miSelectV.Checked
+    End Sub
+    Private Sub miSNP_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miSNP.Click
+        If sequence Is Nothing Then sequence = New ArrayList
+        Dim frm As New SNP
+        frm.Sequences = sequence
+        If frm.ShowDialog() <> Windows.Forms.DialogResult.Yes Then Exit Sub
+        sequence = frm.Sequences
+        If frm.FolderName Is Nothing Then
+            If Me.ImageArray.GetUpperBound(1) < 100 Then Exit Sub
+            For Each str As String In sequence
+                Split_Target(str)
+                SNP_Hunt()
+            Next
+        Else
+            If frm.rboSCF.Checked Then strFileType = ".scf"
+            If frm.rboABI.Checked Then strFileType = ".ab1"
+            If frm.rboABD.Checked Then strFileType = ".abd"
+            If frm.rboRSD.Checked Then strFileType = ".rsd"
+            Run_Batch(frm.FolderName)
+        End If
+    End Sub
+    ''' <summary>
+    ''' Splits a target stored as "5'_A_B_3'" into strStart, strA, strB and strEnd.
+    ''' </summary>
+    Private Sub Split_Target(ByVal str As String)
+        Dim arr() As String = str.Split("_"c)
+        strStart = arr(0)
+        strA = arr(1)
+        strB = arr(2)
+        strEnd = arr(3)
+    End Sub
+    ''' <summary>
+    ''' Opens every file of the kind strFileType in the folder without drawing and hunts every
+    ''' target in it, writing one tab-separated line per file and target to results.txt and one
+    ''' image per found target into the folder.
+    ''' </summary>
+    Private Sub Run_Batch(ByVal strFolder As String)
+        Dim intC, t As Integer
+        Dim res As Result
+        Dim strName As String
+        strFileNames = System.IO.Directory.GetFiles(strFolder, "*" & strFileType)
+        Dim sw As New System.IO.StreamWriter(System.IO.Path.Combine(strFolder, "results.txt"), False)
+        bAutomatic = True
+        Try
+            For Each strFile As String In strFileNames
+                strName = System.IO.Path.GetFileName(strFile)
+                strDataFile = strFile
+                Select Case strFileType
+                    Case ".scf" : intC = SCFOpen(strFile, True)
+                    Case ".rsd" : intC = OpenFile(strFile, True)
+                    Case Else : intC = ABIOpen(strFile, True)
+                End Select
+                For t = 0 To sequence.Count - 1
+                    If intC <> 1 Then
+                        sw.WriteLine(strName & vbTab & sequence(t) & vbTab & "could not be read")
+                        Continue For
+                    End If
+                    Split_Target(sequence(t))
+                    res = SNP_Hunt(System.IO.Path.Combine(strFolder, System.IO.Path.GetFileNameWithoutExtension(strFile) & "_" & (t + 1) & ".png"))
+                    If res.Success Then
+                        sw.WriteLine(strName & vbTab & sequence(t) & vbTab & res.Orientation & vbTab & strType)
+                    Else
+                        sw.WriteLine(strName & vbTab & sequence(t) & vbTab & "not found")
+                    End If
+                Next
+            Next
+        Finally
+            bAutomatic = False
+            sw.Close()
+        End Try
+    End Sub
+    ''' <summary>
+    ''' Reverse complement of a sequence; letters other than A, C, G and T stay as they are.
+    ''' </summary>
+    Private Shared Function Reverse_Complement(ByVal str As String) As String
+        Dim sb As New System.Text.StringBuilder
+        For i As Integer = str.Length - 1 To 0 Step -1
+            Dim j As Integer = "ACGT".IndexOf(str(i))
+            If j = -1 Then sb.Append(str(i)) Else sb.Append("TGCA"(j))
+        Next
+        Return sb.ToString
+    End Function
+    ''' <summary>
+    ''' Index of the 5' flank where it, any one base and the 3' flank stand in a row; -1 if none.
+    ''' </summary>
+    Private Shared Function Find_Target(ByVal strSeq As String, ByVal str5 As String, ByVal str3 As String) As Integer
+        Dim i As Integer = strSeq.IndexOf(str5)
+        Do While i <> -1
+            If i + str5.Length + 1 + str3.Length <= strSeq.Length AndAlso strSeq.Substring(i + str5.Length + 1, str3.Length) = str3 Then Return i
+            i = strSeq.IndexOf(str5, i + 1)
+        Loop
+        Return -1
+    End Function
+    ''' <summary>
+    ''' Finds the target held in strStart, strA, strB and strEnd in the open trace, on either
+    ''' strand, and shows it in an SNP image window; in a batch it saves the image to strImage
+    ''' instead. The call, on the target's strand, is left in strType.
+    ''' </summary>
+    Private Function SNP_Hunt(Optional ByVal strImage As String = "") As Result
+        Dim res As New Result
+        Dim strFirst, strLast As String
+        Dim pFirst, pLast As Point
+        Dim bmp As Bitmap = Nothing
+        res.Ref = Get_Sequence(False)
+        res.Query = strStart & strA & strEnd
+        res.Start_Query_Offset = Find_Target(res.Ref, strStart, strEnd)
+        If res.Start_Query_Offset = -1 Then
+            res.Reverse = True
+            res.Start_Query_Offset = Find_Target(res.Ref, Reverse_Complement(strEnd), Reverse_Complement(strStart))
+        End If
+        res.Success = res.Start_Query_Offset <> -1
+        If Not res.Success Then
+            If Not bAutomatic Then MsgBox("The target was not found in this trace.", MsgBoxStyle.Information, "Not found")
+            Return res
+        End If
+        ' The flank that comes first in trace order is labelled first.
+        If res.Reverse Then
+            strFirst = Reverse_Complement(strEnd)
+            strLast = Reverse_Complement(strStart)
+        Else
+            strFirst = strStart
+            strLast = strEnd
+        End If
+        pFirst = colPBase(res.Start_Query_Offset.ToString)
+        pLast = colPBase((res.Start_Query_Offset + strFirst.Length + strLast.Length).ToString)
+        If bAutomatic Then
+            DrawPlot(pFirst.X, pLast.X + intGap, strFirst, strLast, strA, strB, res.Start_Query_Offset, strImage)
+        Else
+            bmp = DrawPlot(pFirst.X, pLast.X + intGap, strFirst, strLast, strA, strB, res.Start_Query_Offset)
+        End If
+        If res.Reverse Then strType = StrReverse(Reverse_Complement(strType))
+        If bAutomatic Then Return res
+        Dim frm As New SNPImage
+        frm.picSnp.Image = bmp
+        frm.ClientSize = bmp.Size
+        frm.Text = strDataFile.Substring(strDataFile.LastIndexOf("\") + 1) & ": " & strType & " (" & res.Orientation & ")"
+        frm.Show()
+        Return res
+    End Function
 
 End Class

@@ -20,6 +20,7 @@ Partial Public Class Picture
         Dim fG As Single
         Dim fB As Single
         Dim iLength As Integer
+        Dim arrRecords(,) As Integer
 
         'had cases of the file not being found.
         Text = "MegaBace trace of " & strfile.Substring(strfile.LastIndexOf("\") + 1)
@@ -33,6 +34,8 @@ Partial Public Class Picture
             ReDim b(CInt(br.Length))
             br.Read(b, 0, CInt(br.Length))
             br.Close()
+            arrRecords = Read_Records(b)
+            If arrRecords Is Nothing Then Exit Function
 
             ' These are the defaults for each load. Getdraw replaces intGap with a value from the
             ' measured peak spacing unless it finds no peaks.
@@ -46,19 +49,7 @@ Partial Public Class Picture
             ' keep the previous trace.
             Exit Function                                   'useful with explorer, nothing selected. Prob could do a warn
         End Try
-        ReDim ImageArray(4, iLength)
-        'Read in data points. ABIF array. 20 byte blocks .abi file
-        For iVal = 0 To b.GetUpperBound(0) Step 20
-            ' The scan stops at the first 20-byte record whose bytes 2 to 10 equal this marker.
-            ' Records before it fill columns 0 onward, and later columns stay 0.
-            If b(iVal + 2) = 66 And b(iVal + 3) = 65 And b(iVal + 4) = 82 And b(iVal + 5) = 32 And b(iVal + 6) = 67 And b(iVal + 7) = 79 And b(iVal + 8) = 68 And b(iVal + 9) = 69 And b(iVal + 10) = 0 Then Exit For
-            'Convert bytes to integers
-            ImageArray(0, i) = BitConverter.ToInt32(b, iVal + 4)
-            ImageArray(1, i) = BitConverter.ToInt32(b, iVal + 8)
-            ImageArray(2, i) = BitConverter.ToInt32(b, iVal + 12)
-            ImageArray(3, i) = BitConverter.ToInt32(b, iVal + 16)
-            i += 1
-        Next
+        ImageArray = arrRecords
         'going through image array. all the data values. convert to ints and put into smaller array
         'Average of 4 bases
         For i = 0 To ImageArray.GetUpperBound(1) - 4
@@ -163,6 +154,178 @@ Partial Public Class Picture
             ImageArray(3, i) = CInt((ImageArray(3, i + 1) + ImageArray(3, i + 2) + ImageArray(3, i + 3) + ImageArray(3, i + 4)) / 4)
         Next
         Current_type = Seq_Type.rsd
+        Read_data(ImageArray, blnDraw)
+        Return 1
+    End Function
+
+    ''' <summary>
+    ''' Reads a MegaBace file's 20-byte records into rows 0-3 of a new array. Returns Nothing when
+    ''' no record holds the "BAR CODE" marker, so the file is not of this kind.
+    ''' </summary>
+    Private Shared Function Read_Records(ByVal b() As Byte) As Integer(,)
+        Dim iVal As Integer, i As Integer
+        Dim ImageArray(4, CInt((b.GetUpperBound(0) / 20))) As Integer
+        'Read in data points. ABIF array. 20 byte blocks .abi file
+        For iVal = 0 To b.GetUpperBound(0) - 10 Step 20
+            ' The scan stops at the first 20-byte record whose bytes 2 to 10 equal this marker.
+            ' Records before it fill columns 0 onward, and later columns stay 0.
+            If b(iVal + 2) = 66 And b(iVal + 3) = 65 And b(iVal + 4) = 82 And b(iVal + 5) = 32 And b(iVal + 6) = 67 And b(iVal + 7) = 79 And b(iVal + 8) = 68 And b(iVal + 9) = 69 And b(iVal + 10) = 0 Then Return ImageArray
+            'Convert bytes to integers
+            ImageArray(0, i) = BitConverter.ToInt32(b, iVal + 4)
+            ImageArray(1, i) = BitConverter.ToInt32(b, iVal + 8)
+            ImageArray(2, i) = BitConverter.ToInt32(b, iVal + 12)
+            ImageArray(3, i) = BitConverter.ToInt32(b, iVal + 16)
+            i += 1
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' Reads a processed MegaBace .esd file: the same records as .rsd, taken as they are.
+    ''' </summary>
+    Private Function ESDOpen(ByVal strfile As String, ByVal blnDraw As Boolean) As Integer
+        Dim arrRecords(,) As Integer
+        Try
+            arrRecords = Read_Records(System.IO.File.ReadAllBytes(strfile))
+        Catch ex As Exception
+            Return 0
+        End Try
+        If arrRecords Is Nothing Then Return 0
+        Return Load_Trace("Processed MegaBace trace of ", strfile, arrRecords, Seq_Type.rsd, blnDraw)
+    End Function
+
+    ''' <summary>
+    ''' Reads the analysed channels, DATA 9 to 12, of an ABIF file (.ab1 or .abd).
+    ''' </summary>
+    Private Function ABIOpen(ByVal strfile As String, ByVal blnDraw As Boolean) As Integer
+        Return ABIFOpen(strfile, blnDraw, 9, "ABI trace of ")
+    End Function
+
+    ''' <summary>
+    ''' Reads the raw channels, DATA 1 to 4, of an ABIF file.
+    ''' </summary>
+    Private Function ABIRawOpen(ByVal strfile As String, ByVal blnDraw As Boolean) As Integer
+        Return ABIFOpen(strfile, blnDraw, 1, "Raw ABI trace of ")
+    End Function
+
+    ''' <summary>
+    ''' Reads n bytes at p as one big-endian unsigned number.
+    ''' </summary>
+    Private Shared Function BigEndian(ByVal b() As Byte, ByVal p As Integer, ByVal n As Integer) As Integer
+        Dim v As Long
+        For k As Integer = 0 To n - 1
+            v = v * 256 + b(p + k)
+        Next
+        Return CInt(v And &H7FFFFFFF)
+    End Function
+
+    ''' <summary>
+    ''' Reads the four channels DATA intFirstTag to intFirstTag + 3 of an ABIF file into the rows
+    ''' that FWO_ names for them. Returns 0 and keeps the loaded trace when the file is not ABIF.
+    ''' </summary>
+    Private Function ABIFOpen(ByVal strfile As String, ByVal blnDraw As Boolean, ByVal intFirstTag As Integer, ByVal strKind As String) As Integer
+        Dim b() As Byte
+        Dim Channels(3) As DataStructure
+        Dim strOrder As String = ""
+        Dim arrData(,) As Integer
+        Dim i, c, p, v As Integer
+        Try
+            b = System.IO.File.ReadAllBytes(strfile)
+            If System.Text.Encoding.ASCII.GetString(b, 0, 4) <> "ABIF" Then Return 0
+            For i = 0 To BigEndian(b, 18, 4) - 1
+                p = BigEndian(b, 26, 4) + i * 28
+                Dim Entry As New DataStructure
+                Entry.Name = System.Text.Encoding.ASCII.GetString(b, p, 4)
+                Entry.Tag_Number = BigEndian(b, p + 4, 4)
+                Entry.Var_Type = BigEndian(b, p + 8, 2)
+                Entry.Element_Lenght = BigEndian(b, p + 10, 2)
+                Entry.Var_Length = BigEndian(b, p + 12, 4)
+                Entry.byteLenght = BigEndian(b, p + 16, 4)
+                ' Data of four bytes or less sits in the offset field itself.
+                If Entry.byteLenght <= 4 Then Entry.Start = p + 20 Else Entry.Start = BigEndian(b, p + 20, 4)
+                If Entry.Name = "FWO_" And Entry.Tag_Number = 1 Then
+                    Entry.dataString = System.Text.Encoding.ASCII.GetString(b, Entry.Start, Entry.Var_Length)
+                    strOrder = Entry.dataString
+                ElseIf Entry.Name = "DATA" And Entry.Tag_Number >= intFirstTag And Entry.Tag_Number <= intFirstTag + 3 Then
+                    Channels(Entry.Tag_Number - intFirstTag) = Entry
+                End If
+            Next
+            If strOrder.Length < 4 Then Return 0
+            c = 0
+            For i = 0 To 3
+                If Channels(i) Is Nothing Then Return 0
+                Channels(i).Sequence = strOrder.Substring(i, 1).ToUpper
+                If Channels(i).Var_Length > c Then c = Channels(i).Var_Length
+            Next
+            ReDim arrData(4, c - 1)
+            For Each Entry As DataStructure In Channels
+                For i = 0 To Entry.Var_Length - 1
+                    v = BigEndian(b, Entry.Start + i * 2, 2)
+                    If v > &H7FFF Then v -= &H10000
+                    arrData(Entry.Array_Index, i) = v
+                Next
+            Next
+        Catch ex As Exception
+            Return 0
+        End Try
+        Return Load_Trace(strKind, strfile, arrData, Seq_Type.ab1, blnDraw)
+    End Function
+
+    ''' <summary>
+    ''' Reads a Staden .scf trace: second-difference channels from version 3 on, interleaved
+    ''' samples before it. Returns 0 and keeps the loaded trace when the file is not SCF.
+    ''' </summary>
+    Private Function SCFOpen(ByVal strfile As String, ByVal blnDraw As Boolean) As Integer
+        Dim b() As Byte
+        Dim arrData(,) As Integer
+        Dim intSamples, intOffset, intSize, intMask, i, c, v As Integer
+        Dim Channel As New DataStructure
+        Try
+            b = System.IO.File.ReadAllBytes(strfile)
+            If System.Text.Encoding.ASCII.GetString(b, 0, 4) <> ".scf" Then Return 0
+            intSamples = BigEndian(b, 4, 4)
+            intOffset = BigEndian(b, 8, 4)
+            intSize = BigEndian(b, 40, 4)
+            If intSize <> 1 And intSize <> 2 Then Return 0
+            intMask = CInt(2 ^ (8 * intSize)) - 1
+            ReDim arrData(4, intSamples - 1)
+            For c = 0 To 3
+                ' Channels come in the order A, C, G, T; Array_Index gives each one's row.
+                Channel.Sequence = "ACGT".Substring(c, 1)
+                If Val(System.Text.Encoding.ASCII.GetString(b, 36, 4)) >= 3 Then
+                    For i = 0 To intSamples - 1
+                        arrData(Channel.Array_Index, i) = BigEndian(b, intOffset + (c * intSamples + i) * intSize, intSize)
+                    Next
+                    ' Two running sums undo the second differences.
+                    For p As Integer = 1 To 2
+                        v = 0
+                        For i = 0 To intSamples - 1
+                            v = (v + arrData(Channel.Array_Index, i)) And intMask
+                            arrData(Channel.Array_Index, i) = v
+                        Next
+                    Next
+                Else
+                    For i = 0 To intSamples - 1
+                        arrData(Channel.Array_Index, i) = BigEndian(b, intOffset + (i * 4 + c) * intSize, intSize)
+                    Next
+                End If
+            Next
+        Catch ex As Exception
+            Return 0
+        End Try
+        Return Load_Trace("Staden trace of ", strfile, arrData, Seq_Type.scf, blnDraw)
+    End Function
+
+    ''' <summary>
+    ''' Makes a trace read by ESDOpen, ABIFOpen or SCFOpen the loaded one, as OpenFile does, and
+    ''' calls its bases.
+    ''' </summary>
+    Private Function Load_Trace(ByVal strKind As String, ByVal strfile As String, ByVal arrData(,) As Integer, ByVal Kind As Seq_Type, ByVal blnDraw As Boolean) As Integer
+        Text = strKind & strfile.Substring(strfile.LastIndexOf("\") + 1)
+        intGap = 18
+        intStep = 9
+        ImageArray = arrData
+        Current_type = Kind
         Read_data(ImageArray, blnDraw)
         Return 1
     End Function

@@ -595,7 +595,7 @@ Partial Public Class Picture
 		Next
 
 		' Two pixels per scan, matching the 2-pixel step in the drawing loop.
-		bmp = New Bitmap(na * 2, P1.Height, Drawing.Imaging.PixelFormat.Format16bppRgb555)
+		bmp = New Bitmap(na * 2, P1.Height, Drawing.Imaging.PixelFormat.Format24bppRgb)
 		Dim r As Rectangle
 		r.X = 0
 		r.Y = 0

@@ -101,7 +101,7 @@ Partial Public Class Picture
         Next
 
         ' EndP equal to StartP gives zero width, which the Bitmap constructor rejects.
-        bmpImage = New Bitmap(PlotWidth * 2, P1.Height, Imaging.PixelFormat.Format16bppRgb555)
+        bmpImage = New Bitmap(PlotWidth * 2, P1.Height, Imaging.PixelFormat.Format24bppRgb)
         rectSource.X = 0
         rectSource.Y = 0
         rectSource.Width = PlotWidth * 2

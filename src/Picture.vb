@@ -102,6 +102,21 @@ Partial Public Class Picture
         Me.Left = 0
         Me.Top = 0
 
+        Layout_Panels()
+
+        Preview = New PrintPreviewDialog()
+        Preview.UseAntiAlias = True
+        psObj = New PageSettings()
+
+        ' The dialog and psObj refer to the same PageSettings object, so choices made in page
+        ' setup are kept in psObj.
+        ps.PageSettings = psObj
+    End Sub
+
+    ''' <summary>
+    ''' Lays P1-P3 out above cboScale, at start and after a resize.
+    ''' </summary>
+    Private Sub Layout_Panels()
         ' Three equal panels with 8-pixel gaps above, between and below them, so P3 ends 8 pixels
         ' above cboScale. Example: cboScale.Top 632 gives l = 200, tops 8, 216 and 424, with P3
         ' ending at 624. This must follow InitializeComponent, which sets cboScale.Top.
@@ -112,14 +127,6 @@ Partial Public Class Picture
         P2.Top = 16 + l
         P3.Height = l
         P3.Top = 24 + l + l
-
-        Preview = New PrintPreviewDialog()
-        Preview.UseAntiAlias = True
-        psObj = New PageSettings()
-
-        ' The dialog and psObj refer to the same PageSettings object, so choices made in page
-        ' setup are kept in psObj.
-        ps.PageSettings = psObj
     End Sub
 
     'Form overrides dispose to clean up the component list.

@@ -6,7 +6,7 @@ Public Class SNPImage
         ' An empty name or "Cancel" both mean the prompt was dismissed; nothing is saved.
         If SaveFile = "" Or SaveFile = "Cancel" Then Exit Sub
 
-        CType(sender, PictureBox).Image.Save(SaveFile)
+        CType(sender, PictureBox).Image.Save(SaveFile, Imaging.ImageFormat.Bmp)
 
     End Sub
 
