@@ -688,12 +688,12 @@ Partial Public Class Picture
     End Sub
     Private Sub miStats_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miStats.Click
         If Me.ImageArray.GetUpperBound(1) < 100 Then Exit Sub
-        MsgBox("Base" & vbTab & "Peaks" & vbTab & "Average" & vbTab & "Spread" & vbTab & "Limit" & vbCrLf & _
-               "A" & vbTab & iCountA & vbTab & lngAveA & vbTab & Format(sA, "0.0") & vbTab & lA & vbCrLf & _
-               "C" & vbTab & iCountC & vbTab & lngAveC & vbTab & Format(sC, "0.0") & vbTab & lC & vbCrLf & _
-               "G" & vbTab & iCountG & vbTab & lngAveG & vbTab & Format(sG, "0.0") & vbTab & lG & vbCrLf & _
-               "T" & vbTab & iCountT & vbTab & lngAveT & vbTab & Format(sT, "0.0") & vbTab & lT, MsgBoxStyle.Information, "Peak heights")
+        MsgBox(Peak_Line("A", iCountA, lngAveA, sA, lA) & Peak_Line("C", iCountC, lngAveC, sC, lC) & _
+               Peak_Line("G", iCountG, lngAveG, sG, lG) & Peak_Line("T", iCountT, lngAveT, sT, lT), MsgBoxStyle.Information, "Peak heights")
     End Sub
+    Private Shared Function Peak_Line(ByVal strBase As String, ByVal iCount As Integer, ByVal lngAve As Long, ByVal s As Single, ByVal l As Long) As String
+        Return strBase & ": " & iCount & " peaks, average height " & lngAve & ", spread " & Format(s, "0.0") & ", limit " & l & vbCrLf
+    End Function
     Private Sub miVisualStats_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miVisualStats.Click
         miVisualStats.Checked = Not miVisualStats.Checked
         bDraw_Average = miVisualStats.Checked
@@ -702,7 +702,7 @@ Partial Public Class Picture
     End Sub
     Private Sub miBaseCalling_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miBaseCalling.Click
         If Me.ImageArray.GetUpperBound(1) < 100 Then Exit Sub
-        Dim str As String = InputBox("Height a sample must pass to be called as a base.", "Base calling cut off", Y.ToString)
+        Dim str As String = InputBox("Peak height a base call must pass:", "Base calling cut off", Y.ToString)
         If Not IsNumeric(str) Then Exit Sub
         Y = CInt(str)
         Read_data(ImageArray, False)
@@ -822,7 +822,7 @@ Partial Public Class Picture
         End If
         res.Success = res.Start_Query_Offset <> -1
         If Not res.Success Then
-            If Not bAutomatic Then MsgBox("The target was not found in this trace.", MsgBoxStyle.Information, "Not found")
+            If Not bAutomatic Then MsgBox("The target " & strStart & " " & strA & "/" & strB & " " & strEnd & " was not found in this trace.", MsgBoxStyle.Information, "Not found")
             Return res
         End If
         ' The flank that comes first in trace order is labelled first.
