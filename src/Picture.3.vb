@@ -11,7 +11,6 @@ Partial Public Class Picture
         'subroutine for opening and reading files
         'accept opened filename and draw toand display it on picture
 
-        Dim iVal As Integer                                             'iVal is index to move through bytes (20 bytes at a time)
         Dim b() As Byte                                                 'holds the data from the file
         Dim i As Integer, c As Integer
         Dim iMins() As Integer, iGaps() As Integer
@@ -41,9 +40,6 @@ Partial Public Class Picture
             ' measured peak spacing unless it finds no peaks.
             intGap = 18
             intStep = 9
-            ' One column per 20 bytes: a 1000-byte file gives iLength 50, so 51 columns.
-            iLength = CInt((b.GetUpperBound(0) / 20))
-
         Catch ex As Exception
             ' On any open or read failure the function returns 0, and ImageArray and the peak data
             ' keep the previous trace.
@@ -163,8 +159,11 @@ Partial Public Class Picture
     ''' no record holds the "BAR CODE" marker, so the file is not of this kind.
     ''' </summary>
     Private Shared Function Read_Records(ByVal b() As Byte) As Integer(,)
-        Dim iVal As Integer, i As Integer
-        Dim ImageArray(4, CInt((b.GetUpperBound(0) / 20))) As Integer
+        Dim iVal As Integer                                             'iVal is index to move through bytes (20 bytes at a time)
+        Dim i As Integer
+        ' One column per 20 bytes: a 1000-byte file gives iLength 50, so 51 columns.
+        Dim iLength As Integer = CInt((b.GetUpperBound(0) / 20))
+        Dim ImageArray(4, iLength) As Integer
         'Read in data points. ABIF array. 20 byte blocks .abi file
         For iVal = 0 To b.GetUpperBound(0) - 10 Step 20
             ' The scan stops at the first 20-byte record whose bytes 2 to 10 equal this marker.
@@ -251,7 +250,6 @@ Partial Public Class Picture
                 End If
             Next
             If strOrder.Length < 4 Then Return 0
-            c = 0
             For i = 0 To 3
                 If Channels(i) Is Nothing Then Return 0
                 Channels(i).Sequence = strOrder.Substring(i, 1).ToUpper
