@@ -80,18 +80,16 @@ Public Class Result
     ''' <summary>
     ''' Finds how many spaces sit in the shortest prefix of Ref that holds Start_Point non-space
     ''' characters. Each pass moves i forward by the count still missing, and the loop stops once
-    ''' that count repeats. For example, Ref "AC  GT" with Start_Point 3 gives i=5 and returns 2.
+    ''' none is missing. For example, Ref "AC  GT" with Start_Point 3 gives i=5 and returns 2.
     ''' Substring throws if i runs past the end of Ref.
     ''' </summary>
     Public Function Get_Spaces(ByVal Start_Point As Integer) As Integer
         Dim i As Integer = Start_Point
-        Dim x As Integer
         Dim Test_Value As Integer
         Do
-            x = Test_Value
             Test_Value = (Start_Point) - strSpacedRef.Substring(0, i).Replace(" ", "").Length
             i = i + Test_Value
-        Loop Until Test_Value = x
+        Loop Until Test_Value = 0
         Get_Spaces = i - Start_Point
     End Function
     ''' <summary>
@@ -99,13 +97,11 @@ Public Class Result
     ''' </summary>
     Public Function Get_End_Spaces(ByVal Start_Point As Integer) As Integer
         Dim i As Integer = Start_Point
-        Dim x As Integer
         Dim Test_Value As Integer
         Do
-            x = Test_Value
             Test_Value = (Start_Point) - strSpacedRef.Substring(0, i).Replace(" ", "").Length
             i = i + Test_Value
-        Loop Until Test_Value = x
+        Loop Until Test_Value = 0
         Test_Value = strSpacedRef.Substring(i).Length - strSpacedRef.Substring(i).Replace(" ", "").Length
         Get_End_Spaces = Test_Value
     End Function
@@ -121,9 +117,9 @@ Public Class Result
     Public ReadOnly Property Percent_C() As Single
         Get
             Try
-                ' A Nothing query is caught and gives 0. Otherwise the result is the remaining
+                ' A Nothing query is caught and gives 0. Otherwise the result is the removed
                 ' length times 100 over the full length, rounded to one decimal place.
-                Percent_C = Math.Round(((strQuery.ToUpper.Replace("C", "").Length * 100) / strQuery.Length), 1)
+                Percent_C = Math.Round((((strQuery.Length - strQuery.ToUpper.Replace("C", "").Length) * 100) / strQuery.Length), 1)
             Catch ex As Exception
                 Percent_C = 0
             End Try
@@ -132,7 +128,7 @@ Public Class Result
     Public ReadOnly Property Percent_G() As Single
         Get
             Try
-                Percent_G = Math.Round(((strQuery.ToUpper.Replace("G", "").Length * 100) / strQuery.Length), 1)
+                Percent_G = Math.Round((((strQuery.Length - strQuery.ToUpper.Replace("G", "").Length) * 100) / strQuery.Length), 1)
             Catch ex As Exception
                 Percent_G = 0
             End Try

@@ -40,9 +40,11 @@ Public Class SNP
 
     Private Sub TextBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtA.TextChanged, txtB.TextChanged, txtEnd.TextChanged, txtStart.TextChanged
         Dim lcoValue As TextBox = DirectCast(sender, TextBox)
+        Dim lintCaret As Integer = lcoValue.SelectionStart
         ' Upper-casing also covers pasted text, which keeps the case-sensitive duplicate checks
-        ' consistent.
+        ' consistent. Replacing Text moves the caret, so it is put back where the typing was.
         lcoValue.Text = lcoValue.Text.ToUpper
+        lcoValue.SelectionStart = lintCaret
     End Sub
 
     Private Sub TextBox_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtA.KeyPress, txtB.KeyPress, txtEnd.KeyPress, txtStart.KeyPress
@@ -204,6 +206,9 @@ Public Class SNP
                 'Do while there is something to read
                 Do While lcoFileExpReader.Peek() > 0
                     lstrName = lcoFileExpReader.ReadLine()
+                    ' A line that is not four fields joined by "_", such as a blank line, is no
+                    ' target.
+                    If lstrName.Split(CChar("_")).Length < 4 Then Continue Do
 
                     'Check if this sequence has previously been recorded.
                     For lintPosition = 0 To (Me.Sequence.Count - 1)
@@ -230,11 +235,11 @@ Public Class SNP
             End Try
 
             ' This runs even after a read error, so the lines read before the failure are kept and
-            ' shown.
-            Me.cbSequence.Enabled = True
-            Me.cbSequence.SelectedIndex = 0
-            Me.btnRemove.Enabled = True
-            Me.btnBatch.Enabled = True
+            ' shown; with no target left the controls that need one are off.
+            Me.cbSequence.Enabled = Me.Sequence.Count > 0
+            If Me.Sequence.Count > 0 Then Me.cbSequence.SelectedIndex = 0
+            Me.btnRemove.Enabled = Me.Sequence.Count > 0
+            Me.btnBatch.Enabled = Me.Sequence.Count > 0
         Catch exReadFileDataError As Exception
             MsgBox("Could not collect data." & Chr(13) & Chr(10) & exReadFileDataError.Message, MsgBoxStyle.Information, "Error")
         End Try

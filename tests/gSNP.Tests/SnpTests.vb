@@ -77,6 +77,16 @@ Public Class SnpTests
     End Sub
 
     <Fact>
+    Public Sub ResultCountsSpacesAndBaseShares()
+        Dim res As New gSNP.Result With {.Ref = "AC    GT A", .Query = "CCCG"}
+        ' Three non-space characters first stand in "AC    G", after four spaces; one follows it.
+        Assert.Equal(4, res.Get_Spaces(3))
+        Assert.Equal(1, res.Get_End_Spaces(3))
+        Assert.Equal(75.0F, res.Percent_C)
+        Assert.Equal(25.0F, res.Percent_G)
+    End Sub
+
+    <Fact>
     Public Sub DialogAddsPicksAndRemovesTargets()
         Using dlg As New gSNP.SNP
             Dim targets As New ArrayList From {"AAAA_C_G_TTTT"}
