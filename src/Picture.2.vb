@@ -343,6 +343,7 @@ Partial Public Class Picture
             If Me.ImageArray.GetUpperBound(1) < 100 Then Exit Sub
             DrawPlot(-1, -1)
         Catch ex As System.Exception
+            MsgBox("Could not redraw the trace." & vbCrLf & ex.Message, MsgBoxStyle.Information, "Error")
         Finally
             Me.Enabled = True
         End Try
@@ -483,6 +484,7 @@ Partial Public Class Picture
                     MsgBox("This region contains no scan data", MsgBoxStyle.Information, "No data")
                 End If
             Catch ex As System.Exception
+                MsgBox("Could not show the nucleotide." & vbCrLf & ex.Message, MsgBoxStyle.Information, "Error")
             End Try
         End If
     End Sub
@@ -628,12 +630,14 @@ Partial Public Class Picture
             Me.PrintDialog.Document = pd
             If Me.PrintDialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 pd.Print()
-            Else
+            ElseIf Printing.PrinterSettings.InstalledPrinters.Count = 0 Then
+                ' Only a machine with no printer loses the print menus; a cancelled dialog keeps them.
                 Me.miPrint.Enabled = False
                 Me.miPrintP.Enabled = False
                 Me.miPageOri.Enabled = False
             End If
         Catch ex As System.Exception
+            MsgBox("Could not print." & vbCrLf & ex.Message, MsgBoxStyle.Information, "Error")
         Finally
             ' The paging state is reset so the next print starts at page 0, whether this one
             ' printed, was cancelled or failed.
@@ -660,6 +664,7 @@ Partial Public Class Picture
             Preview.Document = pd
             Preview.ShowDialog()
         Catch ex As System.Exception
+            MsgBox("Could not print." & vbCrLf & ex.Message, MsgBoxStyle.Information, "Error")
         Finally
             intStartp = 0 : intEndp = 0 : intScansPerPanelp = 0 : intPanelsPerPagep = 0 : sp = 0 : bpg = 0 : bln = False : intPage = 0
         End Try

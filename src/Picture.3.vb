@@ -27,7 +27,7 @@ Partial Public Class Picture
         Try
         'open specified file. create byte of br.length+1
         'get length of file to be opened and then set an array around that
-            Dim br As New System.IO.FileStream(strfile, System.IO.FileMode.Open)
+            Dim br As New System.IO.FileStream(strfile, System.IO.FileMode.Open, System.IO.FileAccess.Read)
             ' The upper bound equals the file length, so the array has one byte more than the file
             ' and that last byte stays 0.
             ReDim b(CInt(br.Length))

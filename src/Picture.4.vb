@@ -206,7 +206,7 @@ Partial Public Class Picture
 				If BasePair_Score = 0 Then
 					BasePair_Score = 1
 				End If
-				BP(3).Peak3Ratio = BasePair_Score_Temp / BasePair_Score
+				BP(5).Peak3Ratio = BasePair_Score_Temp / BasePair_Score
 				If j53 < BP(5).Peak3Ratio Then
 					j53 = BP(5).Peak3Ratio
 				End If
@@ -237,13 +237,13 @@ Partial Public Class Picture
 		Next
 
 		' We need to add the final two Base Pairs into the BP collection.
-		colProb.Add(BP(0), BP(0).Key.ToString)
-		' Requires at least seven entries in col, since all seven window slots are read here.
-		colProb.Add(BP(1), BP(1).Key.ToString)
-		colProb.Add(BP(2), BP(2).Key.ToString)
-		colProb.Add(BP(3), BP(3).Key.ToString)
-		colProb.Add(BP(4), BP(4).Key.ToString)
-		colProb.Add(BP(5), BP(5).Key.ToString)
+		If BP(0) IsNot Nothing Then colProb.Add(BP(0), BP(0).Key.ToString)
+		' With fewer than seven entries in col the first window slots are still empty and skipped.
+		If BP(1) IsNot Nothing Then colProb.Add(BP(1), BP(1).Key.ToString)
+		If BP(2) IsNot Nothing Then colProb.Add(BP(2), BP(2).Key.ToString)
+		If BP(3) IsNot Nothing Then colProb.Add(BP(3), BP(3).Key.ToString)
+		If BP(4) IsNot Nothing Then colProb.Add(BP(4), BP(4).Key.ToString)
+		If BP(5) IsNot Nothing Then colProb.Add(BP(5), BP(5).Key.ToString)
 		colProb.Add(BP(6), BP(6).Key.ToString)
 
 
@@ -269,13 +269,13 @@ Partial Public Class Picture
 				low -= 1
 			End If
 			If i + 9 > Scores.GetUpperBound(0) Then
-				High -= 1
+				High = Scores.GetUpperBound(0) - i
 			End If
 			For j = i + low To i + High
 				Smooth_Score += Scores(j) ' Add the values
 			Next
 			' Find the average.
-			Smooth_Score = Smooth_Score / (High - low)
+			Smooth_Score = Smooth_Score / (High - low + 1)
 			BP_BASE.SmoothScore = Smooth_Score
 			Smooth_Score = 0
 		Next
@@ -296,7 +296,7 @@ Partial Public Class Picture
 				low -= 1
 			End If
 			If i + 9 > Scores.GetUpperBound(0) Then
-				High -= 1
+				High = Scores.GetUpperBound(0) - i
 			End If
 			For j = i + low To i + High
 				If Scores(j) > Smooth_Score Then
@@ -392,7 +392,7 @@ Partial Public Class Picture
 		' Initialize to the list of base pairs at point P.
 		' The variable above and at this point is being initialized before the print code because
 		' of a bug that I found during earlier debugging of the whole system.
-		If i1 > 0 Then
+		If i1 >= 0 Then
 			For iBase = 0 To colPBase.Count - 1
 				P = colPBase.Item(iBase.ToString)
 				If P.X >= i1 Then
@@ -498,6 +498,8 @@ Partial Public Class Picture
 			iCounter = 0
 			ymax_i = 100
 		End If
+		SolidBrush1.Dispose() : SolidBrush2.Dispose() : f1.Dispose()
+		penr.Dispose() : penb.Dispose() : penk.Dispose() : peng.Dispose()
 
 	End Sub
 
@@ -585,6 +587,8 @@ Partial Public Class Picture
 
 		i1 = 0
 		na = CInt(SeqCounter2 - SeqCounter1)
+		' A single scan still gets a bitmap, two pixels wide.
+		If na = 0 Then na = 1
 		' Detect the maximum Peak height over the Selected region
 		For PanelY = 0 To 3
 			For j1 = SeqCounter1 To SeqCounter2
@@ -617,14 +621,15 @@ Partial Public Class Picture
 
 		Dim scaling As Single
 		' Example: bitmap height 200 and tallest peak 1600 give 0.125, so a value of 800 is drawn
-		' at y 100; maxh then becomes the baseline.
+		' at y 100; maxh then becomes the baseline. A region with no signal is scaled as if 1.
+		If maxh = 0 Then maxh = 1
 		scaling = bmp.Height / maxh
 		maxh = bmp.Height
 
 		SeqX = SeqCounter1
 		na = 0
 		SeqPointX = 0
-		If SeqX > 0 Then
+		If SeqX >= 0 Then
 			For i1 = 0 To colPBase.Count - 1
 				q = colPBase.Item(i1.ToString)
 				If q.X >= SeqX Then
@@ -678,7 +683,8 @@ Partial Public Class Picture
 
 						strType = t
 						' Channels equal to the tallest height are skipped, so PeakHC is the
-						' tallest other channel.
+						' tallest other channel of this base.
+						PeakHC = 0
 						If PeakHT <> Peaks(0) Then
 							PeakHC = Peaks(0)
 							t = "T"
@@ -749,6 +755,8 @@ Partial Public Class Picture
 		bmp = Nothing
 		gs.Dispose()
 		gs = Nothing
+		SolidBrush1.Dispose() : SolidBrush2.Dispose() : SolidBrush4.Dispose() : f1.Dispose()
+		penr.Dispose() : penb.Dispose() : penk.Dispose() : peng.Dispose() : PenR2.Dispose() : PenB2.Dispose() : Pen2.Dispose() : PenG2.Dispose()
 
 	End Sub
 

@@ -89,6 +89,8 @@ Partial Public Class Picture
 
         i2 = 0
         PlotWidth = EndP - StartP
+        ' EndP equal to StartP still gets a bitmap, two pixels wide.
+        If PlotWidth = 0 Then PlotWidth = 1
 
         ' Scales from the largest value of any channel inside the range only, so the tallest peak
         ' shown reaches the top of the bitmap.
@@ -100,13 +102,14 @@ Partial Public Class Picture
             Next
         Next
 
-        ' EndP equal to StartP gives zero width, which the Bitmap constructor rejects.
         bmpImage = New Bitmap(PlotWidth * 2, P1.Height, Imaging.PixelFormat.Format24bppRgb)
         rectSource.X = 0
         rectSource.Y = 0
         rectSource.Width = PlotWidth * 2
         rectSource.Height = P1.Height
-        ' Example: height 300 and peak 1500 give 0.2 pixels per unit.
+        ' Example: height 300 and peak 1500 give 0.2 pixels per unit. A range with no signal is
+        ' scaled as if its peak were 1.
+        If max = 0 Then max = 1
         scalery = bmpImage.Height / max
         ' From here max is the bottom pixel row; a value v is drawn at max - v * scalery.
         max = bmpImage.Height
@@ -116,7 +119,7 @@ Partial Public Class Picture
         PlotWidth = 0
         ZoomScale = 0
 
-        If i > 0 Then 'keep point of seek base
+        If i >= 0 Then 'keep point of seek base
             ' Leaves i2 at the key of the first base at or after the start, with MaxBasePoint on
             ' that base; later keys are then stepped through in order.
             For i2 = 0 To colPBase.Count - 1
@@ -177,6 +180,7 @@ Partial Public Class Picture
 
                         strType = tempMaxBaseIndex
                         '------------------------------------Calculate Rank of SecondMax
+                        tempSecond = 0
                         If Not tempMax = intALL(0) Then
                             tempSecond = intALL(0)
                             tempMaxBaseIndex = "T"
@@ -250,6 +254,10 @@ Partial Public Class Picture
                 Exit For
             End If
         Next
+        gray_pen.Dispose()
+        ftnt.Dispose() : fntB.Dispose() : fntR.Dispose() : SBrush.Dispose()
+        R_redPen1.Dispose() : R_bluePen1.Dispose() : R_blackPen1.Dispose() : R_greenPen1.Dispose()
+        R_redPen2.Dispose() : R_bluePen2.Dispose() : R_blackPen2.Dispose() : R_greenPen2.Dispose()
         Return bmpImage
     End Function
 
@@ -356,6 +364,8 @@ Partial Public Class Picture
         rectSource.Width = P1.Width
         rectSource.Height = P1.Height
 
+        ' The previous drawing's bitmaps are released once the panels show the new ones.
+        Dim old() As Bitmap = b
         ReDim b(shiftCount - 1)
 
         For i2 = 0 To shiftCount - 1
@@ -375,7 +385,7 @@ Partial Public Class Picture
         shiftCount = 0
         i2 = 0
 
-        If i > 0 Then 'keep point of seek base
+        If i >= 0 Then 'keep point of seek base
             For indexCount = 0 To colPBase.Count - 1
 
                 Dim ptmp As Point = colPBase(indexCount.ToString()) 'return to screen length
@@ -433,6 +443,7 @@ Partial Public Class Picture
 
                         strType = tempMaxBaseIndex
                         '------------------------------------Calculate Rank of SecondMax
+                        tempSecond = 0
                         If Not tempMax = intALL(0) Then
                             tempSecond = intALL(0)
                             tempMaxBaseIndex = "T"
@@ -541,6 +552,7 @@ Partial Public Class Picture
                 gray_pen.DrawLine(R_blackPen1, 0, max - CInt(Me.lngAveG * Me.X), b(0).Width, max - CInt(Me.lngAveG * Me.X))
                 gray_pen.DrawLine(R_redPen1, 0, max - CInt(Me.lngAveT * Me.X), b(0).Width, max - CInt(Me.lngAveT * Me.X))
             End If
+            gray_pen.Dispose()
         Next
 
         ' Bitmaps past the third stay in b.
@@ -559,6 +571,10 @@ Partial Public Class Picture
             P3.Image = Nothing
         End If
         PicImage = 0
+        If old IsNot Nothing Then Array.ForEach(old, Sub(bm As Bitmap) bm.Dispose())
+        ftnt.Dispose() : fntB.Dispose() : fntR.Dispose() : SBrush.Dispose()
+        R_redPen1.Dispose() : R_bluePen1.Dispose() : R_blackPen1.Dispose() : R_greenPen1.Dispose()
+        R_redPen2.Dispose() : R_bluePen2.Dispose() : R_blackPen2.Dispose() : R_greenPen2.Dispose()
 
     End Sub
 

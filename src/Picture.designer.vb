@@ -41,7 +41,7 @@ Partial Public Class Picture
     Private Function Maxium_Intensity(ByVal Array_index As Integer, ByVal Array_point As Integer, ByVal PlusMinus As Integer) As Integer
         Dim i, Max_Val As Integer
         Try
-            For i = Array_point - PlusMinus To Array_point + PlusMinus
+            For i = Math.Max(Array_point - PlusMinus, 0) To Math.Min(Array_point + PlusMinus, ImageArray.GetUpperBound(1))
                 If ImageArray(Array_index, i) > Max_Val Then
                     Max_Val = ImageArray(Array_index, i)
                 End If
@@ -57,7 +57,7 @@ Partial Public Class Picture
         Dim Diff, Test_Value As Integer
         Try
             For i = Array_point - (intGap \ 4) + 2 To Array_point + (intGap \ 4) + 2
-                If i > 0 And i < ImageArray.GetUpperBound(1) Then
+                If i >= 0 And i <= ImageArray.GetUpperBound(1) Then
                     If ImageArray(Array_index, i) > Max_Val Then
                         Max_Val = ImageArray(Array_index, i)
                     End If

@@ -101,6 +101,12 @@ Public Class DisplayTests
             Dim pages() As PreviewPageInfo = preview.GetPreviewPageInfo()
             Assert.True(pages.Length > 1)
             Assert.Equal(pages.Length, CInt(GetField(frm, "intPage")))
+            ' The first called base gets its black letter 90 above the first panel's baseline, at
+            ' its scan plus the 50 margin; the traces there are blue, green or red.
+            Dim page As Bitmap = CType(pages(0).Image, Bitmap)
+            Dim x As Integer = 50 + CType(CType(GetField(frm, "colPBase"), Collection)("0"), Point).X
+            Assert.Contains(Enumerable.Range(x, 8).SelectMany(Function(px) Enumerable.Range(76, 12).Select(Function(py) page.GetPixel(px, py))),
+                            Function(c) c.R < 100 And c.G < 100 And c.B < 100)
         End Using
     End Sub
 End Class

@@ -23,10 +23,38 @@ Public Class ReaderTests
     Public Sub ReaderCallsTheTracesBases(ByVal kind As String, ByVal reader As String, ByVal title As String)
         ' OpenFile moves the T channel 5 samples back, so the .rsd trace has its T peaks 5 later.
         Dim p As String = Write(kind, Trace(Seq, If(kind = "rsd", 5, 0)))
-        Using frm As New gSNP.Picture
+        ' The file is held open for reading, as by another program.
+        Using other As New IO.FileStream(p, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read), frm As New gSNP.Picture
             Assert.Equal(1, CallPrivate(frm, reader, p, True))
             Assert.Contains(Seq.Substring(2, Seq.Length - 4), Sequence(frm))
             Assert.StartsWith(title, frm.Text)
+        End Using
+    End Sub
+
+    Private Shared Function Rated(ByVal bases As Collection, ByVal i As Integer) As gSNP.BasePair
+        Return CType(bases(i.ToString), gSNP.BasePair)
+    End Function
+
+    <Fact>
+    Public Sub ShortTracesAreCalledAndBasesAreRatedOnTheirNeighbours()
+        ' The first peak of a trace is not called, so these call five and seven bases.
+        For Each s As String In {"ACGTAC", "ACGTACGT"}
+            Using frm As New gSNP.Picture
+                Assert.Equal(1, CallPrivate(frm, "SCFOpen", Write("scf3", Trace(s)), True))
+                Assert.Equal(s.Substring(1), Sequence(frm))
+            End Using
+        Next
+        Using frm As gSNP.Picture = Loaded("ACGTTGCAAGCTTAGCCATGGA[AG]CCGTACGATCGTAGCTAGGCTAACGTTGCAGT")
+            Dim bases As Collection = CType(GetField(frm, "colProb"), Collection)
+            Dim m As Integer = Sequence(frm).IndexOf("R")
+            ' A base's three-base ratio is the tallest second peak over the lowest peak of it and
+            ' its two neighbours, so the mixed base and its neighbours have a high one.
+            Assert.InRange(Rated(bases, m).Peak3Ratio, 0.6F, 0.8F)
+            Assert.InRange(Rated(bases, m + 1).Peak3Ratio, 0.6F, 0.8F)
+            Assert.InRange(Rated(bases, m - 2).Peak3Ratio, 0F, 0.1F)
+            ' The smoothed score is the average score of bases m - 8 to m + 9, read as 0.85 less it.
+            Dim average As Double = Enumerable.Range(m - 8, 18).Average(Function(j) Rated(bases, j).AverageScore)
+            Assert.Equal(0.85 - average, Rated(bases, m).SmoothScore, 4)
         End Using
     End Sub
 

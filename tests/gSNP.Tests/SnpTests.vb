@@ -77,6 +77,27 @@ Public Class SnpTests
     End Sub
 
     <Fact>
+    Public Sub EveryDrawingCallsTheFirstBaseAndEachMixedBaseOnItsOwn()
+        ' The first two called bases are mixed: A with G, then T with C.
+        Using frm As gSNP.Picture = Loaded("C[AG][TC]GATCCGTACGATCGTAGCTAGGCTAACG")
+            Dim called As Collection = CType(GetField(frm, "colPBase"), Collection)
+            Assert.Equal(Asc("R"), CType(called("0"), Point).Y)
+            Assert.Equal(Asc("Y"), CType(called("1"), Point).Y)
+            ' Images of the region from scan 0 with the first base, or the first two, as the allele;
+            ' strType keeps the last one's call. The 8-argument DrawPlot is the batch's.
+            Dim png As String = TempFile(".png")
+            CallPrivate(frm, "DrawPlot", 0, 200, "", "", "A", "G", 0)
+            Assert.Equal("AG", GetField(frm, "strType"))
+            CallPrivate(frm, "DrawPlot", 0, 200, "", "", "AT", "GC", 0)
+            Assert.Equal("TC", GetField(frm, "strType"))
+            CallPrivate(frm, "DrawPlot", 0, 200, "", "", "A", "G", 0, png)
+            Assert.Equal("AG", GetField(frm, "strType"))
+            CallPrivate(frm, "DrawPlot", 0, 200, "", "", "AT", "GC", 0, png)
+            Assert.Equal("TC", GetField(frm, "strType"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ResultCountsSpacesAndBaseShares()
         Dim res As New gSNP.Result With {.Ref = "AC    GT A", .Query = "CCCG"}
         ' Three non-space characters first stand in "AC    G", after four spaces; one follows it.
