@@ -327,13 +327,13 @@ Partial Public Class Picture
         pd = New System.Drawing.Printing.PrintDocument()
         AddHandler pd.PrintPage, AddressOf pb_Print
         Preview.Document = pd
-        ' Setting the index raises SelectedIndexChanged, which sets X and redraws if data is
+        ' Setting the index raises SelectedIndexChanged, which sets sScale and redraws if data is
         ' loaded.
         cboScale.SelectedIndex = 0
         fSize = Me.Size
     End Sub
     Private Sub cboScale_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboScale.SelectedIndexChanged
-        Get_X()
+        Get_Scale()
         Try
             ' The form stays disabled while the plot is redrawn. Finally re-enables it even after
             ' an exception.
@@ -348,26 +348,26 @@ Partial Public Class Picture
             Me.Enabled = True
         End Try
     End Sub
-    Private Sub Get_X()
+    Private Sub Get_Scale()
         If Me.ImageArray.GetUpperBound(1) < 100 Then Exit Sub
         With Me.cboScale
             Select Case .SelectedIndex
                 ' These cases follow the order of cboScale.Items, so the two lists must change
                 ' together. 0 stands for Auto, and 0.333 and 0.143 approximate 1/3 and 1/7.
-                Case 0 : X = 0
-                Case 1 : X = 10
-                Case 2 : X = 7
-                Case 3 : X = 5
-                Case 4 : X = 3
-                Case 5 : X = 2
-                Case 6 : X = 1
-                Case 7 : X = 1 / 2
-                Case 8 : X = 0.333
-                Case 9 : X = 1 / 5
-                Case 10 : X = 0.143
-                Case 11 : X = 1 / 10
-                Case 12 : X = 1 / 20
-                Case 13 : X = 1 / 50
+                Case 0 : sScale = 0
+                Case 1 : sScale = 10
+                Case 2 : sScale = 7
+                Case 3 : sScale = 5
+                Case 4 : sScale = 3
+                Case 5 : sScale = 2
+                Case 6 : sScale = 1
+                Case 7 : sScale = 1 / 2
+                Case 8 : sScale = 0.333
+                Case 9 : sScale = 1 / 5
+                Case 10 : sScale = 0.143
+                Case 11 : sScale = 1 / 10
+                Case 12 : sScale = 1 / 20
+                Case 13 : sScale = 1 / 50
             End Select
         End With
     End Sub
@@ -380,7 +380,7 @@ Partial Public Class Picture
         str = str.Substring(1)
         If System.IO.File.Exists(str) = False Then Exit Sub
         strDataFile = str
-        Get_X()
+        Get_Scale()
         bRef = False
         ' The loader is chosen by the last three characters. Any other extension leaves intC at 0.
         If str.Substring(str.Length - 3, 3).ToLower = "rsd" Then
@@ -707,9 +707,9 @@ Partial Public Class Picture
     End Sub
     Private Sub miBaseCalling_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miBaseCalling.Click
         If Me.ImageArray.GetUpperBound(1) < 100 Then Exit Sub
-        Dim str As String = InputBox("Peak height a base call must pass:", "Base calling cut off", Y.ToString)
+        Dim str As String = InputBox("Peak height a base call must pass:", "Base calling cut off", iCutOff.ToString)
         If Not IsNumeric(str) Then Exit Sub
-        Y = CInt(str)
+        iCutOff = CInt(str)
         Read_data(ImageArray, False)
     End Sub
     Private Sub miSelectV_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miSelectV.Click

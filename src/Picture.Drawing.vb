@@ -378,7 +378,7 @@ Partial Public Class Picture
 
         ' 30 pixels stay free at the top for the tick numbers at y 5 and the letters at y 20.
         ' Example: height 330 and scale 1500 give 0.2.
-        If Me.X = 0 Then X = (P1.Height - 30) / scale
+        If sScale = 0 Then sScale = (P1.Height - 30) / scale
 
         i = i1
         ' shiftCount is reused from here as a sample counter for the position ticks.
@@ -409,10 +409,10 @@ Partial Public Class Picture
             gray_pen.FillRectangle(SBrush, rectSource)
 
             For pixel = 0 To P1.Width \ 2
-                gray_pen.DrawLine(R_redPen2, i2, max - CInt(ImageArray(0, i) * Me.X), i2 + 2, max - CInt(ImageArray(0, i + 1) * X))
-                gray_pen.DrawLine(R_blackPen2, i2, max - CInt(ImageArray(1, i) * Me.X), i2 + 2, max - CInt(ImageArray(1, i + 1) * X))
-                gray_pen.DrawLine(R_bluePen2, i2, max - CInt(ImageArray(2, i) * Me.X), i2 + 2, max - CInt(ImageArray(2, i + 1) * X))
-                gray_pen.DrawLine(R_greenPen2, i2, max - CInt(ImageArray(3, i) * Me.X), i2 + 2, max - CInt(ImageArray(3, i + 1) * X))
+                gray_pen.DrawLine(R_redPen2, i2, max - CInt(ImageArray(0, i) * sScale), i2 + 2, max - CInt(ImageArray(0, i + 1) * sScale))
+                gray_pen.DrawLine(R_blackPen2, i2, max - CInt(ImageArray(1, i) * sScale), i2 + 2, max - CInt(ImageArray(1, i + 1) * sScale))
+                gray_pen.DrawLine(R_bluePen2, i2, max - CInt(ImageArray(2, i) * sScale), i2 + 2, max - CInt(ImageArray(2, i + 1) * sScale))
+                gray_pen.DrawLine(R_greenPen2, i2, max - CInt(ImageArray(3, i) * sScale), i2 + 2, max - CInt(ImageArray(3, i + 1) * sScale))
 
                 Try
                     If MaxBasePoint.X = i Then
@@ -547,10 +547,10 @@ Partial Public Class Picture
 
             '------------------------------------Display Average Line inside screen without any indexing
             If bDraw_Average Then
-                gray_pen.DrawLine(R_greenPen1, 0, max - CInt(Me.lngAveA * Me.X), b(0).Width, max - CInt(Me.lngAveA * Me.X))
-                gray_pen.DrawLine(R_bluePen1, 0, max - CInt(Me.lngAveC * Me.X), b(0).Width, max - CInt(Me.lngAveC * Me.X))
-                gray_pen.DrawLine(R_blackPen1, 0, max - CInt(Me.lngAveG * Me.X), b(0).Width, max - CInt(Me.lngAveG * Me.X))
-                gray_pen.DrawLine(R_redPen1, 0, max - CInt(Me.lngAveT * Me.X), b(0).Width, max - CInt(Me.lngAveT * Me.X))
+                gray_pen.DrawLine(R_greenPen1, 0, max - CInt(Me.lngAveA * sScale), b(0).Width, max - CInt(Me.lngAveA * sScale))
+                gray_pen.DrawLine(R_bluePen1, 0, max - CInt(Me.lngAveC * sScale), b(0).Width, max - CInt(Me.lngAveC * sScale))
+                gray_pen.DrawLine(R_blackPen1, 0, max - CInt(Me.lngAveG * sScale), b(0).Width, max - CInt(Me.lngAveG * sScale))
+                gray_pen.DrawLine(R_redPen1, 0, max - CInt(Me.lngAveT * sScale), b(0).Width, max - CInt(Me.lngAveT * sScale))
             End If
             gray_pen.Dispose()
         Next

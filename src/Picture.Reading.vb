@@ -363,9 +363,9 @@ Partial Public Class Picture
             If Maxx < ImageArray(1, i) Then Maxx = ImageArray(1, i)
             If Maxx < ImageArray(2, i) Then Maxx = ImageArray(2, i)
             If Maxx < ImageArray(3, i) Then Maxx = ImageArray(3, i)
-            ' Y is set to 50 only at the end of Read_data, so the first trace read after the form
-            ' starts uses threshold 0.
-            If Maxx > Y Then
+            ' The cut-off starts at 50 and is set back to 50 at the end of Read_data, so a cut-off
+            ' chosen by hand holds for one reading only.
+            If Maxx > iCutOff Then
                 ' The first matching case wins, so ties go to G, then C, then A, then T. Row 4
                 ' stores the base's character code: 71 for G, 67 for C, 65 for A and 84 for T,
                 ' from channels 1, 2, 3 and 0.
@@ -392,7 +392,7 @@ Partial Public Class Picture
         CheckSpacing(TypicalSpace)                          'checks the spacing around each peak. if its too close it gets deleted
 
         If blnDraw = False Then DrawPlot(-1, -1)            'out of range value, no files open, do a resize on form
-        Y = 50                                              'where in the y the letters go, put ACGT the graph on the y axis so you can get positive values for the abi
+        iCutOff = 50                                        'the next file is called with the default cut-off again
     End Sub
 
     Private Function Getdraw(ByVal ImageArray(,) As Integer, ByVal intstepper As Integer, ByVal MakeProb As Boolean) As Integer
@@ -437,9 +437,8 @@ Partial Public Class Picture
         Dim intX2 As Integer, intT() As Integer                        'sortgap so you can sort use some intial gap and use how much diff it is from most common gap       
         Dim Gap As Integer, MG As Integer, aG As Integer               'Get most gap
         Dim P1 As Point, P2 As Point
-        ' These locals shadow the form's X and Y fields, so the peak threshold Y is untouched
-        ' here. Local Y counts inserted midpoint peaks minus skipped weak peaks, which keeps
-        ' arrPLength column X + Y aligned with the peak being written.
+        ' Local Y counts inserted midpoint peaks minus skipped weak peaks, which keeps arrPLength
+        ' column X + Y aligned with the peak being written.
         Dim X As Integer, Y As Integer, TypicalSpace As Integer
         Dim intT2 As Integer, intHeight As Integer, intSpacing As Integer
 

@@ -10,8 +10,8 @@ Partial Public Class Picture
     ''' last dimension, so only the column count can vary.
     ''' </summary>
     Private ImageArray(4, 0) As Integer
-    Private X As Single
-    Private Y As Integer = 50
+    Private sScale As Single
+    Private iCutOff As Integer = 50
 
     Private b() As Bitmap
     Private colPBase As New Collection()

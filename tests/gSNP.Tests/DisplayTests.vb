@@ -32,7 +32,7 @@ Public Class DisplayTests
         Using frm As gSNP.Picture = Loaded(Seq)
             Dim auto As String = Pixels(frm.P1.Image)
             frm.cboScale.SelectedIndex = 11
-            Assert.Equal(0.1F, CSng(GetField(frm, "X")))
+            Assert.Equal(0.1F, CSng(GetField(frm, "sScale")))
             Dim tenth As String = Pixels(frm.P1.Image)
             Assert.NotEqual(auto, tenth)
             frm.miNone.PerformClick()
