@@ -416,31 +416,30 @@ Partial Public Class Picture
         DrawPlot(-1, -1)
     End Sub
 
-    Private Sub Pic_MouseDown1(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles P1.MouseUp, P2.MouseUp, P3.MouseUp
+    Private Sub Pic_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles P1.MouseUp, P2.MouseUp, P3.MouseUp
         Dim p As PictureBox = CType(sender, PictureBox)
-        Dim j, aa, k As Integer
+        Dim j, iImage, k As Integer
         If Me.ImageArray.GetUpperBound(1) < 100 Then Exit Sub
         Dim bStart As Boolean, strAt As String, strBt As String
         If bVariant Then
             Try
-                Dim strStart4 As String, strEnd4 As String
                 Dim PicWidth As Integer = b(0).Width \ 2
                 ' The panel Tags "0", "1" and "2" give each panel's offset from the first shown
                 ' image.
-                aa = PicImage + CInt(p.Tag)
+                iImage = PicImage + CInt(p.Tag)
                 ' Two pixels per scan: with b(0).Width 1000, PicImage 2 and a click at X 200 on P2
-                ' (Tag 1), h = 100 + 500 * 3 = 1600.
-                Dim h As Integer = (e.X \ 2) + (PicWidth * aa)
+                ' (Tag 1), iScan = 100 + 500 * 3 = 1600.
+                Dim iScan As Integer = (e.X \ 2) + (PicWidth * iImage)
                 Dim sb As New System.Text.StringBuilder
-                If h < ImageArray.GetUpperBound(1) And h > 0 Then
+                If iScan < ImageArray.GetUpperBound(1) And iScan > 0 Then
                     For Each a As BasePair In colProb
                         j += 1
                         sb.Append(Chr(a.Y))
 
-                        ' A base matches when within 5 scans either side of h. The letters come
+                        ' A base matches when within 5 scans either side of iScan. The letters come
                         ' from the first match, but k keeps the 1-based position of the last
                         ' match.
-                        If a.X + 5 > h And a.X - 5 < h Then
+                        If a.X + 5 > iScan And a.X - 5 < iScan Then
                             k = j
                             If bStart = False Then
                                 strAt = Chr(a.Y)
@@ -468,14 +467,12 @@ Partial Public Class Picture
                     ' bases before it are indices 4 to 13 and the 10 after are 15 to 24. Both
                     ' flanks must be whole.
                     If k > 10 And k < sb.Length - 10 Then
-                        strStart4 = sb.ToString.Substring(k - 11, 10)
-                        strEnd4 = sb.ToString.Substring(k, 10)
+                        strStart = sb.ToString.Substring(k - 11, 10)
+                        strEnd = sb.ToString.Substring(k, 10)
                     Else
                         MsgBox("Did not find a nucleotide near the cursor that is flanked by 10 bases", MsgBoxStyle.Information, "No nucleotide")
                         Exit Sub
                     End If
-                    strStart = strStart4
-                    strEnd = strEnd4
                     strA = strAt
                     strB = strBt
                     SNP_Hunt()

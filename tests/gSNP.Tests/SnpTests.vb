@@ -39,7 +39,7 @@ Public Class SnpTests
             ' Two pixels per scan: the click lands on the scan of the mixed base, called R.
             Dim colPBase As Collection = CType(GetField(frm, "colPBase"), Collection)
             Dim x As Integer = CType(colPBase(Sequence(frm).IndexOf("R").ToString), Point).X * 2 + 4
-            CallPrivate(frm, "Pic_MouseDown1", frm.P1, New MouseEventArgs(MouseButtons.Left, 1, x, 10, 0))
+            CallPrivate(frm, "Pic_MouseUp", frm.P1, New MouseEventArgs(MouseButtons.Left, 1, x, 10, 0))
             Assert.Equal("TAGCCATGGA", GetField(frm, "strStart"))
             Assert.Equal("CCGTACGATC", GetField(frm, "strEnd"))
             Assert.Equal(": AG (forward)", ImageWindows().Single.Text.Substring(ImageWindows().Single.Text.LastIndexOf(":")))
