@@ -1,10 +1,6 @@
 Partial Public Class Picture
     Inherits System.Windows.Forms.Form
 
-#Region " Windows Form Designer generated code "
-
-#End Region
-
 #Region " Code_Alignment "
 
    ''' <summary>
@@ -14,24 +10,23 @@ Partial Public Class Picture
    ''' </summary>
    Private Function DrawPlot(ByVal StartPoint As Integer, ByVal EndPoint As Integer, ByVal StartSeq As String, ByVal EndSeq As String, ByVal AlleleA As String, ByVal AlleleB As String, ByVal Offset As Int32) As Bitmap
         Dim bmpImage As Bitmap
-        Dim max, x1, count, secondMax, thirdMax As Int32
+        Dim max, x1, count As Int32
 
-        Dim MaxBasePoint As Point
+        Dim BasePoint As Point
         Dim rectSource As Rectangle
 
         Dim SBrush As SolidBrush
         Dim fntB As SolidBrush
         Dim fntR As SolidBrush
         Dim ftnt As Font
-        Dim gray_pen As Graphics
+        Dim gs As Graphics
 
         Dim i, i2 As Integer
 
         'Added for do not calculate Y value
-        Dim StartP, EndP, ZoomScale, PlotWidth As Integer
+        Dim StartP, EndP, SeqPointX, PlotWidth As Integer
         Dim scalery As Single
-        Dim intALL(), intBase As Integer, tempMaxBaseIndex As String, tempSecond, tempThird, tempMax As Integer
-        Dim R_redPen As Pen
+        Dim intALL(), intBase As Integer, tempMaxBaseIndex As String, tempSecond, tempMax As Integer
         Dim R_redPen1 As Pen
         Dim R_bluePen1 As Pen
         Dim R_blackPen1 As Pen
@@ -117,40 +112,39 @@ Partial Public Class Picture
         i = StartP
 
         PlotWidth = 0
-        ZoomScale = 0
+        SeqPointX = 0
 
         If i >= 0 Then 'keep point of seek base
-            ' Leaves i2 at the key of the first base at or after the start, with MaxBasePoint on
+            ' Leaves i2 at the key of the first base at or after the start, with BasePoint on
             ' that base; later keys are then stepped through in order.
             For i2 = 0 To colPBase.Count - 1
 
-                Dim ptmp As Point = colPBase(i2.ToString())  'return to screen length
-                MaxBasePoint = ptmp    'Return the Max seek base
+                BasePoint = colPBase(i2.ToString())
 
-                If MaxBasePoint.X >= i Then
+                If BasePoint.X >= i Then
                     Exit For
                 End If
             Next
         End If
-        ZoomScale = 0 'Start X=0
+        SeqPointX = 0 'Start X=0
 
-        gray_pen = Graphics.FromImage(bmpImage)
-        gray_pen.FillRectangle(SBrush, rectSource)
+        gs = Graphics.FromImage(bmpImage)
+        gs.FillRectangle(SBrush, rectSource)
 
         For count = 0 To EndP - StartP
 
             ' The curves are drawn before the Try, so a failure in labelling only drops the label
             ' for this sample.
-            gray_pen.DrawLine(R_redPen2, ZoomScale, max - CInt(ImageArray(0, i) * scalery), ZoomScale + 2, max - CInt(ImageArray(0, i + 1) * scalery))
-            gray_pen.DrawLine(R_blackPen2, ZoomScale, max - CInt(ImageArray(1, i) * scalery), ZoomScale + 2, max - CInt(ImageArray(1, i + 1) * scalery))
-            gray_pen.DrawLine(R_bluePen2, ZoomScale, max - CInt(ImageArray(2, i) * scalery), ZoomScale + 2, max - CInt(ImageArray(2, i + 1) * scalery))
-            gray_pen.DrawLine(R_greenPen2, ZoomScale, max - CInt(ImageArray(3, i) * scalery), ZoomScale + 2, max - CInt(ImageArray(3, i + 1) * scalery))
+            gs.DrawLine(R_redPen2, SeqPointX, max - CInt(ImageArray(0, i) * scalery), SeqPointX + 2, max - CInt(ImageArray(0, i + 1) * scalery))
+            gs.DrawLine(R_blackPen2, SeqPointX, max - CInt(ImageArray(1, i) * scalery), SeqPointX + 2, max - CInt(ImageArray(1, i + 1) * scalery))
+            gs.DrawLine(R_bluePen2, SeqPointX, max - CInt(ImageArray(2, i) * scalery), SeqPointX + 2, max - CInt(ImageArray(2, i + 1) * scalery))
+            gs.DrawLine(R_greenPen2, SeqPointX, max - CInt(ImageArray(3, i) * scalery), SeqPointX + 2, max - CInt(ImageArray(3, i + 1) * scalery))
 
             Try
-                If MaxBasePoint.X = i Then
+                If BasePoint.X = i Then
 
                     If x1 > 0 Then
-                        gray_pen.DrawString(Chr(MaxBasePoint.Y), ftnt, fntB, ZoomScale, 20)
+                        gs.DrawString(Chr(BasePoint.Y), ftnt, fntB, SeqPointX, 20)
                         x1 = x1 - 1
 
                     ElseIf intBase > 0 Then
@@ -208,45 +202,44 @@ Partial Public Class Picture
                             ' S C/G, Y C/T, K G/T.
                             Select Case strType
                                 Case "AC", "CA"
-                                    gray_pen.DrawString("M", ftnt, fntR, ZoomScale, 20)
+                                    gs.DrawString("M", ftnt, fntR, SeqPointX, 20)
                                 Case "AG", "GA"
-                                    gray_pen.DrawString("R", ftnt, fntR, ZoomScale, 20)
+                                    gs.DrawString("R", ftnt, fntR, SeqPointX, 20)
                                 Case "AT", "TA"
-                                    gray_pen.DrawString("W", ftnt, fntR, ZoomScale, 20)
+                                    gs.DrawString("W", ftnt, fntR, SeqPointX, 20)
                                 Case "CG", "GC"
-                                    gray_pen.DrawString("S", ftnt, fntR, ZoomScale, 20)
+                                    gs.DrawString("S", ftnt, fntR, SeqPointX, 20)
                                 Case "CT", "TC"
-                                    gray_pen.DrawString("Y", ftnt, fntR, ZoomScale, 20)
+                                    gs.DrawString("Y", ftnt, fntR, SeqPointX, 20)
                                 Case "GT", "TG"
-                                    gray_pen.DrawString("K", ftnt, fntR, ZoomScale, 20)
+                                    gs.DrawString("K", ftnt, fntR, SeqPointX, 20)
                             End Select
 
                         Else
                             ' A clear call shows the stored letter in red, not the recomputed
                             ' strongest base.
-                            gray_pen.DrawString(Chr(MaxBasePoint.Y), ftnt, fntR, ZoomScale, 20)
+                            gs.DrawString(Chr(BasePoint.Y), ftnt, fntR, SeqPointX, 20)
                             strType = strType.Substring(0, 1)
                         End If
 
                         ' Every base inside the allele span gets a red marker, mixed or not.
-                        gray_pen.DrawLine(Pens.Red, ZoomScale + 4, 50, ZoomScale + 4, P1.Height)
+                        gs.DrawLine(Pens.Red, SeqPointX + 4, 50, SeqPointX + 4, P1.Height)
                         intBase = intBase - 1
 
                     Else
-                        gray_pen.DrawString(Chr(MaxBasePoint.Y), ftnt, fntB, ZoomScale, 20)
+                        gs.DrawString(Chr(BasePoint.Y), ftnt, fntB, SeqPointX, 20)
                     End If
                     i2 = i2 + 1
                     If i2 < colPBase.Count Then
 
-                        Dim ptmp As Point = colPBase(i2.ToString()) 'return to screen length
-                        MaxBasePoint = ptmp    'Return the Max seek base
+                        BasePoint = colPBase(i2.ToString())
 
                     End If
                 End If
             Catch ex As Exception
             End Try
             i = i + 1
-            ZoomScale = ZoomScale + 2
+            SeqPointX = SeqPointX + 2
 
             ' Stops ten samples before the array end or at EndP, so index i + 1 and the i + 2
             ' passed on stay in range.
@@ -254,7 +247,7 @@ Partial Public Class Picture
                 Exit For
             End If
         Next
-        gray_pen.Dispose()
+        gs.Dispose()
         ftnt.Dispose() : fntB.Dispose() : fntR.Dispose() : SBrush.Dispose()
         R_redPen1.Dispose() : R_bluePen1.Dispose() : R_blackPen1.Dispose() : R_greenPen1.Dispose()
         R_redPen2.Dispose() : R_bluePen2.Dispose() : R_blackPen2.Dispose() : R_greenPen2.Dispose()
@@ -266,33 +259,30 @@ Partial Public Class Picture
     ''' first three in P1, P2 and P3. Mixed bases found here are written back into colPBase.
     ''' </summary>
     Private Sub DrawPlot(ByVal StartPoint As Integer, ByVal EndPoint As Integer)
-        Dim i1, ex, i As Integer
+        Dim i1, iEnd, i As Integer
         Dim pixel, picIndex As Integer 'loop count over 2 pixcels
         Dim i2 As Integer
-        Dim max, max_thirdRank, max_secondRank As Integer
-        Dim MaxBasePoint As Point
+        Dim max As Integer
+        Dim BasePoint As Point
         Dim rectSource As Rectangle
 
         Dim scale As Single
 
         Dim SBrush As SolidBrush
-        Dim bShowBase As Boolean   'Draw with showing Bases
-        Dim bShowIndex As Boolean  'Draw with showing Indexs
+        Dim bScanTicks As Boolean   'Draw with scan number ticks
+        Dim bBaseTicks As Boolean   'Draw with base number ticks
 
         Dim fntB As SolidBrush
         Dim fntR As SolidBrush
         Dim ftnt As Font
 
-        Dim gray_pen As Graphics
-        Dim Start As Integer
+        Dim gs As Graphics
         Dim indexCount As Integer
 
-        Dim R_redPen As Pen
         Dim R_redPen1 As Pen
         Dim R_bluePen1 As Pen
         Dim R_blackPen1 As Pen
         Dim R_greenPen1 As Pen
-        Dim xLimit As Integer
         Dim shiftCount As Integer
 
         Dim R_redPen2 As Pen = New Pen(Color.Red, 2)
@@ -310,10 +300,10 @@ Partial Public Class Picture
         R_blackPen1.DashStyle = Drawing2D.DashStyle.Dot
         R_greenPen1.DashStyle = Drawing2D.DashStyle.Dot
 
-        Dim intALL(), intBase As Integer, tempMaxBaseIndex As String, tempSecond, tempThird, tempMax As Integer
+        Dim intALL() As Integer, tempMaxBaseIndex As String, tempSecond, tempMax As Integer
 
         i1 = StartPoint
-        ex = EndPoint
+        iEnd = EndPoint
         bThisway = True
 
 
@@ -336,22 +326,21 @@ Partial Public Class Picture
         ' StartPoint and EndPoint are overwritten, so rendering always starts at sample 0 and
         ' covers the whole array.
         i1 = 0
-        ex = ImageArray.GetUpperBound(1)
+        iEnd = ImageArray.GetUpperBound(1)
         '------------------------------------input BITMAP config
         ftnt = New System.Drawing.Font("Arial", 8) 'design thing
         fntB = New System.Drawing.SolidBrush(System.Drawing.Color.Black) 'design thing
         fntR = New System.Drawing.SolidBrush(System.Drawing.Color.Red) 'design thing
 
-        Start = 0
         indexCount = 0
         ' miScan drives the sample position ticks and miBase the base number ticks; base number
         ' ticks win when both are checked.
-        bShowBase = miScan.Checked
-        bShowIndex = miBase.Checked
+        bScanTicks = miScan.Checked
+        bBaseTicks = miBase.Checked
         ReDim intALL(3)
 
         ' Number of bitmaps. Example: 3150 samples and width 600 give 3150 / 300 + 0.5 = 11.
-        shiftCount = (ex - i1) / (P1.Width / 2) + 0.5
+        shiftCount = (iEnd - i1) / (P1.Width / 2) + 0.5
 
         ' At least three, so P1, P2 and P3 each get a bitmap.
         If shiftCount < 3 Then
@@ -388,10 +377,9 @@ Partial Public Class Picture
         If i >= 0 Then 'keep point of seek base
             For indexCount = 0 To colPBase.Count - 1
 
-                Dim ptmp As Point = colPBase(indexCount.ToString()) 'return to screen length
-                MaxBasePoint = ptmp    'Return the Max seek base
+                BasePoint = colPBase(indexCount.ToString())
 
-                If MaxBasePoint.X >= i Then
+                If BasePoint.X >= i Then
                     Exit For
                 End If
             Next
@@ -405,17 +393,17 @@ Partial Public Class Picture
             i2 = 0
 
             ' i carries over, so each bitmap continues where the previous one stopped.
-            gray_pen = Graphics.FromImage(b(picIndex))
-            gray_pen.FillRectangle(SBrush, rectSource)
+            gs = Graphics.FromImage(b(picIndex))
+            gs.FillRectangle(SBrush, rectSource)
 
             For pixel = 0 To P1.Width \ 2
-                gray_pen.DrawLine(R_redPen2, i2, max - CInt(ImageArray(0, i) * sScale), i2 + 2, max - CInt(ImageArray(0, i + 1) * sScale))
-                gray_pen.DrawLine(R_blackPen2, i2, max - CInt(ImageArray(1, i) * sScale), i2 + 2, max - CInt(ImageArray(1, i + 1) * sScale))
-                gray_pen.DrawLine(R_bluePen2, i2, max - CInt(ImageArray(2, i) * sScale), i2 + 2, max - CInt(ImageArray(2, i + 1) * sScale))
-                gray_pen.DrawLine(R_greenPen2, i2, max - CInt(ImageArray(3, i) * sScale), i2 + 2, max - CInt(ImageArray(3, i + 1) * sScale))
+                gs.DrawLine(R_redPen2, i2, max - CInt(ImageArray(0, i) * sScale), i2 + 2, max - CInt(ImageArray(0, i + 1) * sScale))
+                gs.DrawLine(R_blackPen2, i2, max - CInt(ImageArray(1, i) * sScale), i2 + 2, max - CInt(ImageArray(1, i + 1) * sScale))
+                gs.DrawLine(R_bluePen2, i2, max - CInt(ImageArray(2, i) * sScale), i2 + 2, max - CInt(ImageArray(2, i + 1) * sScale))
+                gs.DrawLine(R_greenPen2, i2, max - CInt(ImageArray(3, i) * sScale), i2 + 2, max - CInt(ImageArray(3, i + 1) * sScale))
 
                 Try
-                    If MaxBasePoint.X = i Then
+                    If BasePoint.X = i Then
                         '------------------------------------
                         '------------------------------------ASCII Startpoint N GetMaxValues
                         intALL(0) = Maxium_Intensity(0, i + 2, 1)
@@ -469,33 +457,33 @@ Partial Public Class Picture
 
                             Select Case strType
                                 Case "AC", "CA"
-                                    MaxBasePoint.Y = Asc("M")
-                                    gray_pen.DrawString("M", ftnt, fntR, i2, 20)
+                                    BasePoint.Y = Asc("M")
+                                    gs.DrawString("M", ftnt, fntR, i2, 20)
                                 Case "AG", "GA"
-                                    MaxBasePoint.Y = Asc("R")
-                                    gray_pen.DrawString("R", ftnt, fntR, i2, 20)
+                                    BasePoint.Y = Asc("R")
+                                    gs.DrawString("R", ftnt, fntR, i2, 20)
                                 Case "AT", "TA"
-                                    MaxBasePoint.Y = Asc("W")
-                                    gray_pen.DrawString("W", ftnt, fntR, i2, 20)
+                                    BasePoint.Y = Asc("W")
+                                    gs.DrawString("W", ftnt, fntR, i2, 20)
                                 Case "CG", "GC"
-                                    MaxBasePoint.Y = Asc("S")
-                                    gray_pen.DrawString("S", ftnt, fntR, i2, 20)
+                                    BasePoint.Y = Asc("S")
+                                    gs.DrawString("S", ftnt, fntR, i2, 20)
                                 Case "CT", "TC"
-                                    MaxBasePoint.Y = Asc("Y")
-                                    gray_pen.DrawString("Y", ftnt, fntR, i2, 20)
+                                    BasePoint.Y = Asc("Y")
+                                    gs.DrawString("Y", ftnt, fntR, i2, 20)
                                 Case "GT", "TG"
-                                    MaxBasePoint.Y = Asc("K")
-                                    gray_pen.DrawString("K", ftnt, fntR, i2, 20)
+                                    BasePoint.Y = Asc("K")
+                                    gs.DrawString("K", ftnt, fntR, i2, 20)
                             End Select
                             ' Point is a structure held by value in the Collection, so the entry
                             ' is replaced under the same key for the ambiguity letter to persist.
                             ' Add appends at the end, and lookups by key are unaffected by that.
                             colPBase.Remove(indexCount.ToString)
-                            colPBase.Add(MaxBasePoint, indexCount.ToString, Nothing, Nothing)
-                            gray_pen.DrawLine(Pens.Red, i2 + 4, 50, i2 + 4, P1.Height)
+                            colPBase.Add(BasePoint, indexCount.ToString, Nothing, Nothing)
+                            gs.DrawLine(Pens.Red, i2 + 4, 50, i2 + 4, P1.Height)
 
                         Else
-                            gray_pen.DrawString(Chr(MaxBasePoint.Y), ftnt, fntB, i2, 20)
+                            gs.DrawString(Chr(BasePoint.Y), ftnt, fntB, i2, 20)
                             strType = strType.Substring(0, 1)
                         End If
 
@@ -504,31 +492,30 @@ Partial Public Class Picture
 
                         If indexCount < colPBase.Count Then
 
-                            Dim ptmp As Point = colPBase(indexCount.ToString()) 'return to screen length
-                            MaxBasePoint = ptmp    'Return the Max seek base
+                            BasePoint = colPBase(indexCount.ToString())
 
                         End If
                     End If
 
-                    If bShowIndex Then
+                    If bBaseTicks Then
                         ' k only changes when a base is passed, so the tick lands on that base;
                         ' indexCount has already advanced, hence the - 1.
                         If k = 11 Then
 
                             k = 1
 
-                            gray_pen.DrawLine(Pens.Black, i2, b(0).Height, i2, 30)
-                            gray_pen.DrawString((indexCount - 1).ToString, ftnt, fntB, i2, 5)
+                            gs.DrawLine(Pens.Black, i2, b(0).Height, i2, 30)
+                            gs.DrawString((indexCount - 1).ToString, ftnt, fntB, i2, 5)
                         End If
 
-                    ElseIf bShowBase Then
+                    ElseIf bScanTicks Then
                         shiftCount = shiftCount + 1
                         ' Starting from sample 0, the ticks fall on samples 100, 200 and 300.
                         If shiftCount = 101 Then
                             shiftCount = 1
-                            gray_pen.DrawLine(Pens.Black, i2, b(0).Height, i2, 30)
+                            gs.DrawLine(Pens.Black, i2, b(0).Height, i2, 30)
 
-                            gray_pen.DrawString(i.ToString, ftnt, fntB, i2, 5)
+                            gs.DrawString(i.ToString, ftnt, fntB, i2, 5)
                         End If
                     End If
                 Catch ex1 As Exception
@@ -537,9 +524,9 @@ Partial Public Class Picture
                 i = i + 1
                 i2 = i2 + 2
 
-                ' Stops 100 samples before the end or at ex; Exit For leaves only this bitmap's
+                ' Stops 100 samples before the end or at iEnd; Exit For leaves only this bitmap's
                 ' loop.
-                If i + 1 > ImageArray.GetUpperBound(1) - 100 Or i + 1 > ex Then
+                If i + 1 > ImageArray.GetUpperBound(1) - 100 Or i + 1 > iEnd Then
                     Exit For
                 End If
 
@@ -547,12 +534,12 @@ Partial Public Class Picture
 
             '------------------------------------Display Average Line inside screen without any indexing
             If bDraw_Average Then
-                gray_pen.DrawLine(R_greenPen1, 0, max - CInt(Me.lngAveA * sScale), b(0).Width, max - CInt(Me.lngAveA * sScale))
-                gray_pen.DrawLine(R_bluePen1, 0, max - CInt(Me.lngAveC * sScale), b(0).Width, max - CInt(Me.lngAveC * sScale))
-                gray_pen.DrawLine(R_blackPen1, 0, max - CInt(Me.lngAveG * sScale), b(0).Width, max - CInt(Me.lngAveG * sScale))
-                gray_pen.DrawLine(R_redPen1, 0, max - CInt(Me.lngAveT * sScale), b(0).Width, max - CInt(Me.lngAveT * sScale))
+                gs.DrawLine(R_greenPen1, 0, max - CInt(Me.lngAveA * sScale), b(0).Width, max - CInt(Me.lngAveA * sScale))
+                gs.DrawLine(R_bluePen1, 0, max - CInt(Me.lngAveC * sScale), b(0).Width, max - CInt(Me.lngAveC * sScale))
+                gs.DrawLine(R_blackPen1, 0, max - CInt(Me.lngAveG * sScale), b(0).Width, max - CInt(Me.lngAveG * sScale))
+                gs.DrawLine(R_redPen1, 0, max - CInt(Me.lngAveT * sScale), b(0).Width, max - CInt(Me.lngAveT * sScale))
             End If
-            gray_pen.Dispose()
+            gs.Dispose()
         Next
 
         ' Bitmaps past the third stay in b.
