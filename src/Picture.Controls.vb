@@ -638,7 +638,7 @@ Partial Public Class Picture
         Finally
             ' The paging state is reset so the next print starts at page 0, whether this one
             ' printed, was cancelled or failed.
-            intStartp = 0 : intEndp = 0 : intScansPerPanelp = 0 : intPanelsPerPagep = 0 : sp = 0 : bpg = 0 : bln = False : intPage = 0
+            intStartp = 0 : intEndp = 0 : intScansPerPanelp = 0 : intPanelsPerPagep = 0 : intScanTick = 0 : intBaseTick = 0 : bFirstPage = False : intPage = 0
         End Try
     End Sub
 
@@ -647,7 +647,7 @@ Partial Public Class Picture
     ''' Makes the document that print and print preview render with pb_Print.
     ''' </summary>
     Private Sub New_Document()
-        bln = True
+        bFirstPage = True
         pd = New System.Drawing.Printing.PrintDocument()
         AddHandler pd.PrintPage, AddressOf pb_Print
         ' Margins are in hundredths of an inch, so 50 gives half an inch on every side.
@@ -663,7 +663,7 @@ Partial Public Class Picture
         Catch ex As System.Exception
             MsgBox("Could not print." & vbCrLf & ex.Message, MsgBoxStyle.Information, "Error")
         Finally
-            intStartp = 0 : intEndp = 0 : intScansPerPanelp = 0 : intPanelsPerPagep = 0 : sp = 0 : bpg = 0 : bln = False : intPage = 0
+            intStartp = 0 : intEndp = 0 : intScansPerPanelp = 0 : intPanelsPerPagep = 0 : intScanTick = 0 : intBaseTick = 0 : bFirstPage = False : intPage = 0
         End Try
     End Sub
     Private Sub Page_Orientation(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miLandscape.Click, miPortrait.Click

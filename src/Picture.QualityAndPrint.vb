@@ -312,8 +312,8 @@ Partial Public Class Picture
 
 	Private Sub TracePrint(ByVal pd As Printing.PrintDocument)
 
-		' Clearing bln makes later pages keep intStartp instead of restarting at scan 0.
-		bln = False
+		' Clearing bFirstPage makes later pages keep intStartp instead of restarting at scan 0.
+		bFirstPage = False
 
 		Dim pageRectangle As Rectangle = pd.DefaultPageSettings.Bounds
 
@@ -338,14 +338,14 @@ Partial Public Class Picture
 		Dim f1 As New Font("Arial", 7)
 		Dim i1, no, iBase As Integer
 		Dim PanelX, PanelY As Integer
-		Dim iPass As Boolean
+		Dim bScanTicks As Boolean
 
 		iBase = 0
 
-		iPass = miScan.Checked
+		bScanTicks = miScan.Checked
 
-		Dim bestand As Boolean
-		bestand = miBase.Checked
+		Dim bBaseTicks As Boolean
+		bBaseTicks = miBase.Checked
 
 		' Note the printing Code below:
 		' The advantage to using the print code below is that it will calculate the actual dimensions
@@ -357,9 +357,9 @@ Partial Public Class Picture
 
 		Dim ymax_i As Integer
 
-		' bln must be set before printing starts so the first page resets the layout and the start
-		' scan.
-		If bln Then
+		' bFirstPage must be set before printing starts so the first page resets the layout and the
+		' start scan.
+		If bFirstPage Then
 			TracePrint(pd)
 		End If
 
@@ -402,9 +402,9 @@ Partial Public Class Picture
 		End If
 
 
-		' Aligns the base counter so ticks fall on every tenth base number. Example: iBase 23
-		' gives bpg 3; eight bases later bpg reaches 11 and the tick is labelled 30.
-		bpg = iBase - CInt((iBase - 5) / 10) * 10
+		' Aligns the base counter so ticks fall on every tenth base number. Example: iBase 23 gives
+		' intBaseTick 3; eight bases later intBaseTick reaches 11 and the tick is labelled 30.
+		intBaseTick = iBase - CInt((iBase - 5) / 10) * 10
 		intPage += 1
 
 
@@ -450,26 +450,26 @@ Partial Public Class Picture
 						If iBase <= colPBase.Count - 1 Then ' error catch here
 							P = colPBase.Item(iBase.ToString)
 						End If
-						bpg += 1 ' Increment the GS counter
+						intBaseTick += 1 ' Increment the base tick counter
 					End If
 				Catch ex As Exception
 				End Try
 				' First Type of irregularity
 				' Type 1 column index counter
-				If bestand Then ' Basepairs go every 10th base
-					If bpg = 11 Then
-						bpg = 1
+				If bBaseTicks Then ' Basepairs go every 10th base
+					If intBaseTick = 11 Then
+						intBaseTick = 1
 						g1.DrawLine(Pens.Black, no, ymax_i, no, ymax_i - 99)
 						g1.DrawString((iBase - 1).ToString, f1, SolidBrush1, no, ymax_i - 99)
 					End If
-				ElseIf iPass Then
+				ElseIf bScanTicks Then
 					' Type 2 Column indexing
 					' Every 100th base goes we detect a column
-					sp += 1
-					' sp is a field and is not reset between pages, so the every-100-scan ticks
-					' continue across pages.
-					If sp = 101 Then
-						sp = 1
+					intScanTick += 1
+					' intScanTick is a field and is not reset between pages, so the every-100-scan
+					' ticks continue across pages.
+					If intScanTick = 101 Then
+						intScanTick = 1
 						g1.DrawLine(Pens.Black, no, ymax_i, no, ymax_i - 99)
 						g1.DrawString(i1.ToString, f1, SolidBrush1, no, ymax_i - 99)
 					End If

@@ -76,9 +76,9 @@ Partial Public Class Picture
     Private intEndp As Integer
     Private intScansPerPanelp As Integer
     Private intPanelsPerPagep As Integer
-    Private sp As Integer
-    Private bln As Boolean
-    Private bpg As Integer
+    Private intScanTick As Integer
+    Private bFirstPage As Boolean
+    Private intBaseTick As Integer
     Private intPage As Integer
 
 
