@@ -13,11 +13,11 @@ Partial Public Class Picture
 
         Dim b() As Byte                                                 'holds the data from the file
         Dim i As Integer, c As Integer
-        Dim iMins() As Integer, iGaps() As Integer
-        Dim avea As Single, arrt() As Integer
-        Dim fR As Single
-        Dim fG As Single
-        Dim fB As Single
+        Dim iMinG() As Integer, iMinC() As Integer
+        Dim fBaseT As Single, iMinA() As Integer
+        Dim fBaseG As Single
+        Dim fBaseA As Single
+        Dim fBaseC As Single
         Dim iLength As Integer
         Dim arrRecords(,) As Integer
 
@@ -58,36 +58,36 @@ Partial Public Class Picture
             ImageArray(3, i) = CInt((ImageArray(3, i + 1) + ImageArray(3, i + 2) + ImageArray(3, i + 3) + ImageArray(3, i + 4)) / 4)
         Next
         'skewing of graphs, keeping flat
-        Dim UpperNumber() As Integer
+        Dim iMinT() As Integer
         ' There is one slot per 100 samples, plus one. An upper bound of 1234 gives 12, so 13
         ' slots, and the last slot holds a partial window.
         iLength = ImageArray.GetUpperBound(1) \ 100
-        ReDim UpperNumber(iLength)
-        ReDim iGaps(iLength)
-        ReDim arrt(iLength)
-        ReDim iMins(iLength)
+        ReDim iMinT(iLength)
+        ReDim iMinC(iLength)
+        ReDim iMinA(iLength)
+        ReDim iMinG(iLength)
         iLength = 0
         i = 0
-        UpperNumber(iLength) = Integer.MaxValue
-        iMins(iLength) = Integer.MaxValue
-        iGaps(iLength) = Integer.MaxValue
-        arrt(iLength) = Integer.MaxValue
-        ' UpperNumber, iMins, iGaps and arrt get the per-window minimum of channels 0 to 3. Each
+        iMinT(iLength) = Integer.MaxValue
+        iMinG(iLength) = Integer.MaxValue
+        iMinC(iLength) = Integer.MaxValue
+        iMinA(iLength) = Integer.MaxValue
+        ' iMinT, iMinG, iMinC and iMinA get the per-window minimum of channels 0 to 3. Each
         ' starts at Integer.MaxValue so the first sample always replaces it. Sample 0 is never
         ' included.
         For c = 1 To ImageArray.GetUpperBound(1)
-            If ImageArray(0, c) < UpperNumber(iLength) Then UpperNumber(iLength) = ImageArray(0, c)
-            If ImageArray(1, c) < iMins(iLength) Then iMins(iLength) = ImageArray(1, c)
-            If ImageArray(2, c) < iGaps(iLength) Then iGaps(iLength) = ImageArray(2, c)
-            If ImageArray(3, c) < arrt(iLength) Then arrt(iLength) = ImageArray(3, c)
+            If ImageArray(0, c) < iMinT(iLength) Then iMinT(iLength) = ImageArray(0, c)
+            If ImageArray(1, c) < iMinG(iLength) Then iMinG(iLength) = ImageArray(1, c)
+            If ImageArray(2, c) < iMinC(iLength) Then iMinC(iLength) = ImageArray(2, c)
+            If ImageArray(3, c) < iMinA(iLength) Then iMinA(iLength) = ImageArray(3, c)
             i = (i + 1)
             If i = 100 Then
                 i = 0
                 iLength = iLength + 1
-                UpperNumber(iLength) = Integer.MaxValue
-                iMins(iLength) = Integer.MaxValue
-                iGaps(iLength) = Integer.MaxValue
-                arrt(iLength) = Integer.MaxValue
+                iMinT(iLength) = Integer.MaxValue
+                iMinG(iLength) = Integer.MaxValue
+                iMinC(iLength) = Integer.MaxValue
+                iMinA(iLength) = Integer.MaxValue
             End If
         Next c
         i = 0
@@ -96,14 +96,14 @@ Partial Public Class Picture
             ' The baseline runs from this window's minimum toward the next window's. At i = 0 it
             ' is 1.01 times this window's minimum; at i = 50 it is 0.5 of the next plus 0.51 of
             ' this one.
-            avea = CInt((UpperNumber(iLength + 1) * ((i) / 100)) + (UpperNumber(iLength) * ((101 - i) / 100)))
-            fR = CInt((iMins(iLength + 1) * ((i) / 100)) + (iMins(iLength) * ((101 - i) / 100)))
-            fB = CInt((iGaps(iLength + 1) * ((i) / 100)) + (iGaps(iLength) * ((101 - i) / 100)))
-            fG = CInt((arrt(iLength + 1) * ((i) / 100)) + (arrt(iLength) * ((101 - i) / 100)))
-            ImageArray(0, c) = ImageArray(0, c) - CInt(avea) + 1
-            ImageArray(1, c) = ImageArray(1, c) - CInt(fR) + 1
-            ImageArray(2, c) = ImageArray(2, c) - CInt(fB) + 1
-            ImageArray(3, c) = ImageArray(3, c) - CInt(fG) + 1
+            fBaseT = CInt((iMinT(iLength + 1) * ((i) / 100)) + (iMinT(iLength) * ((101 - i) / 100)))
+            fBaseG = CInt((iMinG(iLength + 1) * ((i) / 100)) + (iMinG(iLength) * ((101 - i) / 100)))
+            fBaseC = CInt((iMinC(iLength + 1) * ((i) / 100)) + (iMinC(iLength) * ((101 - i) / 100)))
+            fBaseA = CInt((iMinA(iLength + 1) * ((i) / 100)) + (iMinA(iLength) * ((101 - i) / 100)))
+            ImageArray(0, c) = ImageArray(0, c) - CInt(fBaseT) + 1
+            ImageArray(1, c) = ImageArray(1, c) - CInt(fBaseG) + 1
+            ImageArray(2, c) = ImageArray(2, c) - CInt(fBaseC) + 1
+            ImageArray(3, c) = ImageArray(3, c) - CInt(fBaseA) + 1
 
             i = (i + 1)
             If i = 100 Then
@@ -111,7 +111,7 @@ Partial Public Class Picture
                 iLength = iLength + 1
                 ' This keeps iLength + 1 inside the window arrays, so samples past the last full
                 ' window keep interpolating between the final two windows, with i restarting at 0.
-                If iLength + 1 > UpperNumber.GetUpperBound(0) Then iLength = iLength - 1
+                If iLength + 1 > iMinT.GetUpperBound(0) Then iLength = iLength - 1
             End If
         Next c
         'noise filter, looks at values and adjusts Image histogram to them
