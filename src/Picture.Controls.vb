@@ -423,12 +423,12 @@ Partial Public Class Picture
         Dim bStart As Boolean, strAt As String, strBt As String
         If bVariant Then
             Try
-                Dim PicWidth As Integer = b(0).Width \ 2
+                Dim PicWidth As Integer = bmpImages(0).Width \ 2
                 ' The panel Tags "0", "1" and "2" give each panel's offset from the first shown
                 ' image.
                 iImage = PicImage + CInt(p.Tag)
-                ' Two pixels per scan: with b(0).Width 1000, PicImage 2 and a click at X 200 on P2
-                ' (Tag 1), iScan = 100 + 500 * 3 = 1600.
+                ' Two pixels per scan: with bmpImages(0).Width 1000, PicImage 2 and a click at X 200
+                ' on P2 (Tag 1), iScan = 100 + 500 * 3 = 1600.
                 Dim iScan As Integer = (e.X \ 2) + (PicWidth * iImage)
                 Dim sb As New System.Text.StringBuilder
                 If iScan < ImageArray.GetUpperBound(1) And iScan > 0 Then
@@ -494,13 +494,13 @@ Partial Public Class Picture
     Private Sub NextPic()
         Try
             If Me.ImageArray.GetUpperBound(1) < 100 Then Exit Sub
-            ' Only advance while the third panel, b(PicImage + 2), has not yet reached the last
-            ' image, so all three panels always index inside b.
-            If PicImage + 1 + 1 <> b.GetUpperBound(0) Then
+            ' Only advance while the third panel, bmpImages(PicImage + 2), has not yet reached the
+            ' last image, so all three panels always index inside bmpImages.
+            If PicImage + 1 + 1 <> bmpImages.GetUpperBound(0) Then
                 PicImage += 1
-                P1.Image = b(PicImage)
-                P2.Image = b(PicImage + 1)
-                P3.Image = b(PicImage + 2)
+                P1.Image = bmpImages(PicImage)
+                P2.Image = bmpImages(PicImage + 1)
+                P3.Image = bmpImages(PicImage + 2)
             End If
         Catch ex As System.Exception
         End Try
@@ -511,9 +511,9 @@ Partial Public Class Picture
             ' Image 0 is the first page, so the index never goes below zero.
             If PicImage <> 0 Then
                 PicImage -= 1
-                P1.Image = b(PicImage)
-                P2.Image = b(PicImage + 1)
-                P3.Image = b(PicImage + 2)
+                P1.Image = bmpImages(PicImage)
+                P2.Image = bmpImages(PicImage + 1)
+                P3.Image = bmpImages(PicImage + 2)
             End If
         Catch ex As System.Exception
         End Try

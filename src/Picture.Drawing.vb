@@ -354,11 +354,11 @@ Partial Public Class Picture
         rectSource.Height = P1.Height
 
         ' The previous drawing's bitmaps are released once the panels show the new ones.
-        Dim old() As Bitmap = b
-        ReDim b(shiftCount - 1)
+        Dim old() As Bitmap = bmpImages
+        ReDim bmpImages(shiftCount - 1)
 
         For i2 = 0 To shiftCount - 1
-            b(i2) = New Bitmap(P1.Width, P1.Height, Drawing.Imaging.PixelFormat.Format32bppArgb)
+            bmpImages(i2) = New Bitmap(P1.Width, P1.Height, Drawing.Imaging.PixelFormat.Format32bppArgb)
         Next
         max = P1.Height
         If scale = 0 Then
@@ -389,11 +389,11 @@ Partial Public Class Picture
         ' starts at 0. Ticks then fall on bases 10, 20 and 30 as k reaches 11 and resets to 1.
         Dim k As Integer = indexCount - CInt((indexCount - 5) / 10) * 10
 
-        For picIndex = 0 To b.GetUpperBound(0)
+        For picIndex = 0 To bmpImages.GetUpperBound(0)
             i2 = 0
 
             ' i carries over, so each bitmap continues where the previous one stopped.
-            gs = Graphics.FromImage(b(picIndex))
+            gs = Graphics.FromImage(bmpImages(picIndex))
             gs.FillRectangle(SBrush, rectSource)
 
             For pixel = 0 To P1.Width \ 2
@@ -504,7 +504,7 @@ Partial Public Class Picture
 
                             k = 1
 
-                            gs.DrawLine(Pens.Black, i2, b(0).Height, i2, 30)
+                            gs.DrawLine(Pens.Black, i2, bmpImages(0).Height, i2, 30)
                             gs.DrawString((indexCount - 1).ToString, ftnt, fntB, i2, 5)
                         End If
 
@@ -513,7 +513,7 @@ Partial Public Class Picture
                         ' Starting from sample 0, the ticks fall on samples 100, 200 and 300.
                         If shiftCount = 101 Then
                             shiftCount = 1
-                            gs.DrawLine(Pens.Black, i2, b(0).Height, i2, 30)
+                            gs.DrawLine(Pens.Black, i2, bmpImages(0).Height, i2, 30)
 
                             gs.DrawString(i.ToString, ftnt, fntB, i2, 5)
                         End If
@@ -534,26 +534,26 @@ Partial Public Class Picture
 
             '------------------------------------Display Average Line inside screen without any indexing
             If bDraw_Average Then
-                gs.DrawLine(R_greenPen1, 0, max - CInt(Me.lngAveA * sScale), b(0).Width, max - CInt(Me.lngAveA * sScale))
-                gs.DrawLine(R_bluePen1, 0, max - CInt(Me.lngAveC * sScale), b(0).Width, max - CInt(Me.lngAveC * sScale))
-                gs.DrawLine(R_blackPen1, 0, max - CInt(Me.lngAveG * sScale), b(0).Width, max - CInt(Me.lngAveG * sScale))
-                gs.DrawLine(R_redPen1, 0, max - CInt(Me.lngAveT * sScale), b(0).Width, max - CInt(Me.lngAveT * sScale))
+                gs.DrawLine(R_greenPen1, 0, max - CInt(Me.lngAveA * sScale), bmpImages(0).Width, max - CInt(Me.lngAveA * sScale))
+                gs.DrawLine(R_bluePen1, 0, max - CInt(Me.lngAveC * sScale), bmpImages(0).Width, max - CInt(Me.lngAveC * sScale))
+                gs.DrawLine(R_blackPen1, 0, max - CInt(Me.lngAveG * sScale), bmpImages(0).Width, max - CInt(Me.lngAveG * sScale))
+                gs.DrawLine(R_redPen1, 0, max - CInt(Me.lngAveT * sScale), bmpImages(0).Width, max - CInt(Me.lngAveT * sScale))
             End If
             gs.Dispose()
         Next
 
-        ' Bitmaps past the third stay in b.
-        If b.GetUpperBound(0) >= 2 Then
-            P1.Image = b(0)
-            P2.Image = b(1)
-            P3.Image = b(2)
+        ' Bitmaps past the third stay in bmpImages.
+        If bmpImages.GetUpperBound(0) >= 2 Then
+            P1.Image = bmpImages(0)
+            P2.Image = bmpImages(1)
+            P3.Image = bmpImages(2)
 
-        ElseIf b.GetUpperBound(0) = 2 Then
-            P1.Image = b(0)
-            P2.Image = b(1)
+        ElseIf bmpImages.GetUpperBound(0) = 2 Then
+            P1.Image = bmpImages(0)
+            P2.Image = bmpImages(1)
             P3.Image = Nothing
-        ElseIf b.GetUpperBound(0) = 1 Then
-            P1.Image = b(0)
+        ElseIf bmpImages.GetUpperBound(0) = 1 Then
+            P1.Image = bmpImages(0)
             P2.Image = Nothing
             P3.Image = Nothing
         End If

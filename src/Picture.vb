@@ -13,7 +13,7 @@ Partial Public Class Picture
     Private sScale As Single
     Private iCutOff As Integer = 50
 
-    Private b() As Bitmap
+    Private bmpImages() As Bitmap
     Private colPBase As New Collection()
     Dim PicImage As Integer
 

@@ -13,7 +13,7 @@ Public Class DisplayTests
     <Fact>
     Public Sub PanelsShowTheTraceAndPageThroughIt()
         Using frm As gSNP.Picture = Loaded(Seq)
-            Dim b() As Bitmap = CType(GetField(frm, "b"), Bitmap())
+            Dim b() As Bitmap = CType(GetField(frm, "bmpImages"), Bitmap())
             Assert.True(b.Length > 3)
             Assert.Same(b(0), frm.P1.Image)
             Assert.Same(b(2), frm.P3.Image)
