@@ -384,20 +384,20 @@ Partial Public Class Picture
         bRef = False
         ' The loader is chosen by the last three characters. Any other extension leaves intC at 0.
         If str.Substring(str.Length - 3, 3).ToLower = "rsd" Then
-            intC = OpenFile((str), False)
+            intC = OpenFile(str, False)
 
         ElseIf str.Substring(str.Length - 3, 3).ToLower = "ab1" Then
             If strF = "4" Then
-                intC = ABIRawOpen((str), False)
+                intC = ABIRawOpen(str, False)
             Else
-                intC = ABIOpen((str), False)
+                intC = ABIOpen(str, False)
             End If
         ElseIf str.Substring(str.Length - 3, 3).ToLower = "scf" Then
             intC = SCFOpen(str, False)
         ElseIf str.Substring(str.Length - 3, 3).ToLower = "esd" Then
-            intC = ESDOpen((str), False)
+            intC = ESDOpen(str, False)
         ElseIf str.Substring(str.Length - 3, 3).ToLower = "abd" Then
-            intC = ABIOpen((str), False)
+            intC = ABIOpen(str, False)
         End If
 
 
@@ -573,14 +573,14 @@ Partial Public Class Picture
                         pB = CType(colPBase(i.ToString), Point)
                         If (intTemp3 - pB.X) > 25 Then Exit For
                         intTemp3 = pB.X
-                        strSeq = Chr(CInt(pB.Y)) & strSeq
+                        strSeq = Chr(pB.Y) & strSeq
                     Next i
                     intTemp3 = 100000000
                     For i = j + 1 To colPBase.Count - 1
                         pB = CType(colPBase(i.ToString), Point)
                         If (pB.X - intTemp3) > 25 Then Exit For
                         intTemp3 = pB.X
-                        strSeq = strSeq & Chr(CInt(pB.Y))
+                        strSeq = strSeq & Chr(pB.Y)
                     Next i
                 End If
             Else
@@ -593,7 +593,7 @@ Partial Public Class Picture
                 Else
                     For i = 0 To colPBase.Count - 1
                         pB = CType(colPBase(i.ToString), Point)
-                        strSeq = strSeq & Chr(CInt(pB.Y))
+                        strSeq = strSeq & Chr(pB.Y)
                     Next i
                 End If
             End If

@@ -24,7 +24,7 @@ Partial Public Class Picture
 		Dim BasePair_Score As Integer
 		Dim BasePair_Score_Temp As Integer
 		Dim Smooth_Score As Single
-		Dim j53, j97, j73 As Single
+		Dim Max_Peak3Ratio, Max_Peak7Ratio, Max_SpaceRatio As Single
 		Dim iCount As Integer
 		Dim l As Integer
 		Dim lastpoint As Point
@@ -121,7 +121,7 @@ Partial Public Class Picture
 			If iCount > 6 Then
 				' BP(0) is about to be shifted out, so it is stored now; this keeps colProb keyed
 				' and ordered 0 to n-1.
-				colProb.Add(BP(0), BP(0).Key.ToString)
+				colProb.Add(BP(0), BP(0).Key)
 			End If
 
 
@@ -176,11 +176,11 @@ Partial Public Class Picture
 				' highest second peak of 100 gives Peak7Ratio 0.25.
 				BP(3).SpaceRatio = l / P_Width
 				BP(3).Peak7Ratio = BasePair_Score_Temp / BasePair_Score
-				If j73 < BP(3).SpaceRatio Then
-					j73 = BP(3).SpaceRatio
+				If Max_SpaceRatio < BP(3).SpaceRatio Then
+					Max_SpaceRatio = BP(3).SpaceRatio
 				End If
-				If j97 < BP(3).Peak7Ratio Then
-					j97 = BP(3).Peak7Ratio
+				If Max_Peak7Ratio < BP(3).Peak7Ratio Then
+					Max_Peak7Ratio = BP(3).Peak7Ratio
 				End If
 
 				BasePair_Score = 1000000
@@ -207,8 +207,8 @@ Partial Public Class Picture
 					BasePair_Score = 1
 				End If
 				BP(5).Peak3Ratio = BasePair_Score_Temp / BasePair_Score
-				If j53 < BP(5).Peak3Ratio Then
-					j53 = BP(5).Peak3Ratio
+				If Max_Peak3Ratio < BP(5).Peak3Ratio Then
+					Max_Peak3Ratio = BP(5).Peak3Ratio
 				End If
 			ElseIf iCount > 1 Then
 				' From the third base on, BP(4) to BP(6) hold the last three bases, so a
@@ -229,22 +229,22 @@ Partial Public Class Picture
 					BasePair_Score = 1
 				End If
 				BP(5).Peak3Ratio = BasePair_Score_Temp / BasePair_Score
-				If j53 < BP(5).Peak3Ratio Then
-					j53 = BP(5).Peak3Ratio
+				If Max_Peak3Ratio < BP(5).Peak3Ratio Then
+					Max_Peak3Ratio = BP(5).Peak3Ratio
 				End If
 			End If
 
 		Next
 
 		' We need to add the final two Base Pairs into the BP collection.
-		If BP(0) IsNot Nothing Then colProb.Add(BP(0), BP(0).Key.ToString)
+		If BP(0) IsNot Nothing Then colProb.Add(BP(0), BP(0).Key)
 		' With fewer than seven entries in col the first window slots are still empty and skipped.
-		If BP(1) IsNot Nothing Then colProb.Add(BP(1), BP(1).Key.ToString)
-		If BP(2) IsNot Nothing Then colProb.Add(BP(2), BP(2).Key.ToString)
-		If BP(3) IsNot Nothing Then colProb.Add(BP(3), BP(3).Key.ToString)
-		If BP(4) IsNot Nothing Then colProb.Add(BP(4), BP(4).Key.ToString)
-		If BP(5) IsNot Nothing Then colProb.Add(BP(5), BP(5).Key.ToString)
-		colProb.Add(BP(6), BP(6).Key.ToString)
+		If BP(1) IsNot Nothing Then colProb.Add(BP(1), BP(1).Key)
+		If BP(2) IsNot Nothing Then colProb.Add(BP(2), BP(2).Key)
+		If BP(3) IsNot Nothing Then colProb.Add(BP(3), BP(3).Key)
+		If BP(4) IsNot Nothing Then colProb.Add(BP(4), BP(4).Key)
+		If BP(5) IsNot Nothing Then colProb.Add(BP(5), BP(5).Key)
+		colProb.Add(BP(6), BP(6).Key)
 
 
 		' Finished creating the BP collection, we now need to start calculating overall Quality and Quality smoothened.
@@ -586,7 +586,7 @@ Partial Public Class Picture
 		' Figure out the actual size and width of the bitmap
 
 		i1 = 0
-		na = CInt(SeqCounter2 - SeqCounter1)
+		na = SeqCounter2 - SeqCounter1
 		' A single scan still gets a bitmap, two pixels wide.
 		If na = 0 Then na = 1
 		' Detect the maximum Peak height over the Selected region
@@ -642,7 +642,7 @@ Partial Public Class Picture
 		gs = Graphics.FromImage(bmp)
 		gs.FillRectangle(SolidBrush4, r)
 
-		For j1 = 0 To CInt(SeqCounter2 - SeqCounter1)
+		For j1 = 0 To SeqCounter2 - SeqCounter1
 			gs.DrawLine(penr, SeqPointX, maxh - CInt(ImageArray(0, SeqX) * scaling), SeqPointX + 2, maxh - CInt(ImageArray(0, SeqX + 1) * scaling))
 			gs.DrawLine(penk, SeqPointX, maxh - CInt(ImageArray(1, SeqX) * scaling), SeqPointX + 2, maxh - CInt(ImageArray(1, SeqX + 1) * scaling))
 			gs.DrawLine(penb, SeqPointX, maxh - CInt(ImageArray(2, SeqX) * scaling), SeqPointX + 2, maxh - CInt(ImageArray(2, SeqX + 1) * scaling))
