@@ -6,7 +6,7 @@ Public Class BasePair
     Private i2Peak, i2Index As Integer
     Private iSpace As Integer
     Private sProbCom(3) As Single
-    Private iSmooth As Single
+    Private sSmooth As Single
     Private sQ As Single
     Private sCutOff As Single
 
@@ -22,12 +22,12 @@ Public Class BasePair
         Get
             ' Inverted and floored at zero: a stored 0.25 reads as 0.6, and anything above 0.85
             ' reads as 0.
-            Dim s As Single = 0.85 - iSmooth
+            Dim s As Single = 0.85 - sSmooth
             If s < 0 Then s = 0
             Return s
         End Get
         Set(ByVal value As Single)
-            iSmooth = value
+            sSmooth = value
         End Set
     End Property
     Public Property Quality() As Single

@@ -7,7 +7,7 @@ Public Class DataStructure
     Private intStart As Integer
     Private intLength As Integer
     Private intBLength As Integer
-    Private strTag As String
+    Private strData As String
     Private intTag_Number As Integer
     Private intType As Integer
     Private intEleLen As Integer
@@ -108,10 +108,10 @@ Public Class DataStructure
 
     Public Property dataString() As String
         Get
-            dataString = strTag
+            dataString = strData
         End Get
         Set(ByVal Value As String)
-            strTag = Value
+            strData = Value
         End Set
     End Property
 #End Region

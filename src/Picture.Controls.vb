@@ -519,7 +519,7 @@ Partial Public Class Picture
         End Try
     End Sub
     Private Function Get_Sequence(ByVal clip As Boolean) As String
-        Dim intTemp3 As Integer
+        Dim intLastX As Integer
         Dim A As BasePair
         Dim pB As Point
         Dim strSeq, strSeq2 As String
@@ -571,15 +571,15 @@ Partial Public Class Picture
                     ' first step in each direction from stopping.
                     For i = j To 0 Step -1
                         pB = CType(colPBase(i.ToString), Point)
-                        If (intTemp3 - pB.X) > 25 Then Exit For
-                        intTemp3 = pB.X
+                        If (intLastX - pB.X) > 25 Then Exit For
+                        intLastX = pB.X
                         strSeq = Chr(pB.Y) & strSeq
                     Next i
-                    intTemp3 = 100000000
+                    intLastX = 100000000
                     For i = j + 1 To colPBase.Count - 1
                         pB = CType(colPBase(i.ToString), Point)
-                        If (pB.X - intTemp3) > 25 Then Exit For
-                        intTemp3 = pB.X
+                        If (pB.X - intLastX) > 25 Then Exit For
+                        intLastX = pB.X
                         strSeq = strSeq & Chr(pB.Y)
                     Next i
                 End If

@@ -175,7 +175,7 @@ Public Class SNP
     End Sub
 
     Private Sub miOpen_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miOpen.Click
-        Dim lintPosition As Integer, lintUnknown As Integer, lstrName As String
+        Dim lintPosition As Integer, lintDuplicate As Integer, lstrName As String
         Dim lstrFile As String
 
         lstrFile = FileAccessClass.FileString(FileAccessClass.FileJob.Open, "open target sequences", "Text file (*.txt)|*.txt")
@@ -213,20 +213,20 @@ Public Class SNP
                     'Check if this sequence has previously been recorded.
                     For lintPosition = 0 To (Me.Sequence.Count - 1)
                         If Me.Sequence.Item(lintPosition).ToString = lstrName Then
-                            lintUnknown = 1
+                            lintDuplicate = 1
                             Exit For
                         End If
                     Next
 
                     'Add the new sequence and reset
-                    If lintUnknown = 0 Then
+                    If lintDuplicate = 0 Then
                         Me.Sequence.Add(lstrName)
                         Me.cbSequence.Items.Add(Me.Sequence.Count.ToString)
                     Else
                         ' The flag is cleared here so the next line is checked fresh; lines
                         ' repeated within the file are skipped too, because earlier lines are
                         ' already in the list.
-                        lintUnknown = 0
+                        lintDuplicate = 0
                     End If
                 Loop
                 lcoFileExpReader.Close()
