@@ -1,7 +1,7 @@
 Partial Public Class Picture
     Inherits System.Windows.Forms.Form
 
-#Region " Code_Alignment "
+#Region " Drawing "
 
    ''' <summary>
    ''' Renders samples StartPoint..EndPoint into one bitmap, two pixels per sample. The first
@@ -23,7 +23,6 @@ Partial Public Class Picture
 
         Dim i, i2 As Integer
 
-        'Added for do not calculate Y value
         Dim StartP, EndP, SeqPointX, PlotWidth As Integer
         Dim scalery As Single
         Dim intALL(), intBase As Integer, tempMaxBaseIndex As String, tempSecond, tempMax As Integer

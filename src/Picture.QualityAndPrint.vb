@@ -336,7 +336,7 @@ Partial Public Class Picture
 
 		Dim g1 As Graphics
 		Dim f1 As New Font("Arial", 7)
-		Dim i1, no, iBase As Integer
+		Dim i1, PixelX, iBase As Integer
 		Dim PanelX, PanelY As Integer
 		Dim bScanTicks As Boolean
 
@@ -427,24 +427,24 @@ Partial Public Class Picture
 		' Panels are the block of scans fitting on a line.
 		For PanelY = 0 To intPanelsPerPagep - 1
 			' Starting point of Scans in a panel
-			no = 50 ' First scan location
+			PixelX = 50 ' First scan location
 			g1.DrawRectangle(penk, 50, ymax_i - 100, intScansPerPanelp, 100)
 			For PanelX = 0 To intScansPerPanelp
 				'intScansPerPanel is the number of bases per scan to be printed
 				' Exception handling needs to be worked on.
 
-				g1.DrawLine(penr, no, ymax_i - CInt(ImageArray(0, i1) * yscaling), no + 1, ymax_i - CInt(ImageArray(0, i1 + 1) * yscaling))
-				g1.DrawLine(penk, no, ymax_i - CInt(ImageArray(1, i1) * yscaling), no + 1, ymax_i - CInt(ImageArray(1, i1 + 1) * yscaling))
-				g1.DrawLine(penb, no, ymax_i - CInt(ImageArray(2, i1) * yscaling), no + 1, ymax_i - CInt(ImageArray(2, i1 + 1) * yscaling))
-				g1.DrawLine(peng, no, ymax_i - CInt(ImageArray(3, i1) * yscaling), no + 1, ymax_i - CInt(ImageArray(3, i1 + 1) * yscaling))
+				g1.DrawLine(penr, PixelX, ymax_i - CInt(ImageArray(0, i1) * yscaling), PixelX + 1, ymax_i - CInt(ImageArray(0, i1 + 1) * yscaling))
+				g1.DrawLine(penk, PixelX, ymax_i - CInt(ImageArray(1, i1) * yscaling), PixelX + 1, ymax_i - CInt(ImageArray(1, i1 + 1) * yscaling))
+				g1.DrawLine(penb, PixelX, ymax_i - CInt(ImageArray(2, i1) * yscaling), PixelX + 1, ymax_i - CInt(ImageArray(2, i1 + 1) * yscaling))
+				g1.DrawLine(peng, PixelX, ymax_i - CInt(ImageArray(3, i1) * yscaling), PixelX + 1, ymax_i - CInt(ImageArray(3, i1 + 1) * yscaling))
 				' A failed collection lookup only skips the label; the trace keeps drawing.
 				Try
 					If P.X = i1 Then
 						Select Case P.Y
 							Case Asc("A"), Asc("C"), Asc("G"), Asc("T")
-								g1.DrawString(Chr(P.Y), f1, SolidBrush1, no, ymax_i - 90)
+								g1.DrawString(Chr(P.Y), f1, SolidBrush1, PixelX, ymax_i - 90)
 							Case Else
-								g1.DrawString(Chr(P.Y), f1, SolidBrush2, no, ymax_i - 90)
+								g1.DrawString(Chr(P.Y), f1, SolidBrush2, PixelX, ymax_i - 90)
 						End Select
 						iBase += 1
 						If iBase <= colPBase.Count - 1 Then ' error catch here
@@ -459,8 +459,8 @@ Partial Public Class Picture
 				If bBaseTicks Then ' Basepairs go every 10th base
 					If intBaseTick = 11 Then
 						intBaseTick = 1
-						g1.DrawLine(Pens.Black, no, ymax_i, no, ymax_i - 99)
-						g1.DrawString((iBase - 1).ToString, f1, SolidBrush1, no, ymax_i - 99)
+						g1.DrawLine(Pens.Black, PixelX, ymax_i, PixelX, ymax_i - 99)
+						g1.DrawString((iBase - 1).ToString, f1, SolidBrush1, PixelX, ymax_i - 99)
 					End If
 				ElseIf bScanTicks Then
 					' Type 2 Column indexing
@@ -470,12 +470,12 @@ Partial Public Class Picture
 					' ticks continue across pages.
 					If intScanTick = 101 Then
 						intScanTick = 1
-						g1.DrawLine(Pens.Black, no, ymax_i, no, ymax_i - 99)
-						g1.DrawString(i1.ToString, f1, SolidBrush1, no, ymax_i - 99)
+						g1.DrawLine(Pens.Black, PixelX, ymax_i, PixelX, ymax_i - 99)
+						g1.DrawString(i1.ToString, f1, SolidBrush1, PixelX, ymax_i - 99)
 					End If
 				End If
 				i1 += 1
-				no += 1
+				PixelX += 1
 				If i1 + 1 > ImageArray.GetUpperBound(1) - 500 Or i1 + 1 > intEndp Then
 					Exit For
 				End If

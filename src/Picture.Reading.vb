@@ -36,7 +36,7 @@ Partial Public Class Picture
             arrRecords = Read_Records(b)
             If arrRecords Is Nothing Then Exit Function
 
-            ' These are the defaults for each load. Getdraw replaces intGap with a value from the
+            ' These are the defaults for each load. GetPeaks replaces intGap with a value from the
             ' measured peak spacing unless it finds no peaks.
             intGap = 18
             intStep = 9
@@ -385,8 +385,8 @@ Partial Public Class Picture
             End If
         Next
 
-        ' intStep is 9, so Getdraw works with a step of 13.
-        TypicalSpace = Getdraw(ImageArray, intStep, True)
+        ' intStep is 9, so GetPeaks works with a step of 13.
+        TypicalSpace = GetPeaks(ImageArray, intStep, True)
         'now we have the peaks in a collection
         Stats()
         CheckSpacing(TypicalSpace)                          'checks the spacing around each peak. if its too close it gets deleted
@@ -395,7 +395,7 @@ Partial Public Class Picture
         iCutOff = 50                                        'the next file is called with the default cut-off again
     End Sub
 
-    Private Function Getdraw(ByVal ImageArray(,) As Integer, ByVal intstepper As Integer, ByVal MakeProb As Boolean) As Integer
+    Private Function GetPeaks(ByVal ImageArray(,) As Integer, ByVal intstepper As Integer, ByVal MakeProb As Boolean) As Integer
         Dim CollectTemp As New Collection                           'temp collection of x,y peaks (x,y) (ABC..)
         Dim arrPLength(,) As Integer
 

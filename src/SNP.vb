@@ -48,10 +48,10 @@ Public Class SNP
     End Sub
 
     Private Sub TextBox_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtA.KeyPress, txtB.KeyPress, txtEnd.KeyPress, txtStart.KeyPress
-        Dim lstrValueOne As String
+        Dim lstrNotBases As String
         Dim lintResult As Integer
-        lstrValueOne = "QWERYUIOPSDFHJKLZXVBNM"
-        lintResult = lstrValueOne.IndexOf(CStr(e.KeyChar).ToUpper)
+        lstrNotBases = "QWERYUIOPSDFHJKLZXVBNM"
+        lintResult = lstrNotBases.IndexOf(CStr(e.KeyChar).ToUpper)
         ' Marking the key handled blocks every letter except A, C, G and T; digits, punctuation
         ' and control keys such as Backspace still get through.
         If lintResult <> -1 Then
